@@ -1,7 +1,6 @@
 using JallaTro.AppsSettings;
 using JallaTro.Models.AppsControl;
 using BravoBex.LogicExtender;
-using BravoBex.MainApp;
 using System;
 using System.ComponentModel;
 using System.Windows;

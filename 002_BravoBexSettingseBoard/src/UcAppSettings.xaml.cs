@@ -1,10 +1,8 @@
 using JallaTro.AppsSettings;
 using JallaTro.Models.AppsControl;
-using BravoBex.MainApp;
 using Infragistics.Controls.Editors;
 using System.Windows;
 using System.Windows.Controls;
-using static BravoBex.CCollibKeys;
 
 namespace BravoBex.Settings_eBoard
 {

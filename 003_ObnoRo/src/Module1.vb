@@ -134,7 +134,7 @@ Module Module1
             If IsNothing(TorsatraSharedData.SqlServerName) Then
                 TorsatraSharedData.SqlServerName = ImprintSettings.SqlServerName
                 TorsatraSharedData.SqlDatabasesArray = {ImprintSettings.SqlDatabaseName}
-                TorsatraSharedData.SysadmPassword = EncryptXml.DecryptText(ImprintSettings.EncryptSysPwd, "YOUR-ENCRYPTION-PASSPHRASE")
+                TorsatraSharedData.SysadmPassword = EncryptXml.DecryptText(ImprintSettings.EncryptSysPwd, "ENCRYPTION-KEY-PLACEHOLDER")
             End If
         Catch ex As Exception
             MsgBox("Error while loading settings " & vbCrLf & ex.Message, MsgBoxStyle.Critical, "TELVENEX")

@@ -28,7 +28,7 @@ Public Class FDownloadUpdateAzure
         Try
             If NewMainAppVersionAvailable Then
 
-                Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl), Nothing)
+                Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl))
                 Dim ZipBlob As BlobItem = BlobContainerClient.GetBlobs.FirstOrDefault(Function(x) x.Name = BlobToDownloadName)
                 If IsNothing(ZipBlob) = False Then
                     If oParentAppBackupsFolder.EndsWith("\") = False Then
@@ -85,7 +85,7 @@ Public Class FDownloadUpdateAzure
         Try
             If NewMainAppVersionAvailable Then
 
-                Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl), Nothing)
+                Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl))
                 Dim ZipBlob As BlobItem = BlobContainerClient.GetBlobs.FirstOrDefault(Function(x) x.Name = BlobToDownloadName)
                 If IsNothing(ZipBlob) = False Then
                     If oParentAppBackupsFolder.EndsWith("\") = False Then
@@ -127,7 +127,7 @@ Public Class FDownloadUpdateAzure
     End Sub
     Public Sub DownloadAddOnsOrRevealDashboardsUpdates(AzureContainerUrlByVal As String, DestinationFolder As String)
         Try
-            Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(AzureContainerUrlByVal), Nothing)
+            Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(AzureContainerUrlByVal))
             Dim ZipBlobs As System.Collections.Generic.IEnumerable(Of BlobItem) = BlobContainerClient.GetBlobs.Where(Function(x) x.Name.StartsWith("BMSAddOn") Or
                                                 x.Name.EndsWith("rdash") Or
                                                 x.Name.EndsWith("rdash") Or
@@ -215,7 +215,7 @@ Public Class FDownloadUpdateAzure
     End Function
 
     Public Sub BlobDownload_OLD(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
-        Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl), Nothing)
+        Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl))
         Dim ZipBlob As BlobItem = BlobContainerClient.GetBlobs.FirstOrDefault(Function(x) x.Name = BlobToDownloadName)
 
         If IsNothing(ZipBlob) = False Then
@@ -268,7 +268,7 @@ Public Class FDownloadUpdateAzure
 
     Public Async Function DownloadAsync(imgName As String, cancelToken As CancellationToken) As Task
         Try
-            Dim AzureContainer As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl), Nothing)
+            Dim AzureContainer As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl))
             Dim ZipBlob As BlobClient = AzureContainer.GetBlobClient(imgName)
 
             Dim fileStream As System.IO.FileStream = File.OpenWrite(My.Application.Info.DirectoryPath & "\" & imgName)

@@ -96,18 +96,18 @@ Public Class FSmartViewsCommon
             ' "Stock Audit".
             If oDGV.Name = "DGV_RESULTS" Then
                 'then we need to append the selected audit folder
-                oCompletePathToSmartViewsForGridExtension = BmsSharedData.GridSmartViewsFolder & "\" & "Audits" & "\" & StringOperations.RemoveSpecialCharacters(oDGV.Text.Split("(")(0).Trim) & "\" & StringOperations.RemoveSpecialCharacters(TB_NAME.Text) & ".lyt"
+                oCompletePathToSmartViewsForGridExtension = TorsatraSharedData.GridSmartViewsFolder & "\" & "Audits" & "\" & StringOperations.RemoveSpecialCharacters(oDGV.Text.Split("(")(0).Trim) & "\" & StringOperations.RemoveSpecialCharacters(TB_NAME.Text) & ".lyt"
             Else
                 ' Other grids get one folder per control name, e.g.
                 ' <GridSmartViewsFolder>\DGV_ORDERS\<name>.lyt.
-                oCompletePathToSmartViewsForGridExtension = BmsSharedData.GridSmartViewsFolder & "\" & oDGV.Name & "\" & StringOperations.RemoveSpecialCharacters(TB_NAME.Text) & ".lyt"
+                oCompletePathToSmartViewsForGridExtension = TorsatraSharedData.GridSmartViewsFolder & "\" & oDGV.Name & "\" & StringOperations.RemoveSpecialCharacters(TB_NAME.Text) & ".lyt"
             End If
 
             ' Creates the target folder first, so SaveAsXml always has a folder to write into.
             If My.Computer.FileSystem.DirectoryExists(Path.GetDirectoryName(oCompletePathToSmartViewsForGridExtension)) = False Then My.Computer.FileSystem.CreateDirectory(Path.GetDirectoryName(oCompletePathToSmartViewsForGridExtension))
             oDGV.DisplayLayout.SaveAsXml(oCompletePathToSmartViewsForGridExtension, Infragistics.Win.UltraWinGrid.PropertyCategories.All)
             ' Runs after SaveAsXml with the same path, so it works on the file just written.
-            SharedXmlSerializerUtility.CreateBackupFileWTimeStamp(oCompletePathToSmartViewsForGridExtension, BmsSharedData.GridSmartViewsBackupFolder)
+            SharedXmlSerializerUtility.CreateBackupFileWTimeStamp(oCompletePathToSmartViewsForGridExtension, TorsatraSharedData.GridSmartViewsBackupFolder)
             RefreshSmartViews()
             MsgBox("Smart View saved.", MsgBoxStyle.Information, "BMS365")
 

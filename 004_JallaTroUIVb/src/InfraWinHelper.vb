@@ -590,9 +590,9 @@ Public Class InfraWinHelper
 
             Dim oREVEAL As New FRevealDashboardFromUltraGrid
             'Grid is set after the next 3 rows; this is the reason we have ImportDashboard and ImportDashboardForDataTable inside FRevealDashboardFromUltraGrid.
-            oREVEAL.PathToFolderForDashboards = BmsSharedData.RevealDashboardsForGridsFolder
-            oREVEAL.PathToFolderForDashboardsBackups = BmsSharedData.RevealDashboardsForGridsBackupsFolder
-            oREVEAL.PathToFolderForDashboardsTemplates = BmsSharedData.RevealDashboardsForGridsTemplatesFolder
+            oREVEAL.PathToFolderForDashboards = TorsatraSharedData.RevealDashboardsForGridsFolder
+            oREVEAL.PathToFolderForDashboardsBackups = TorsatraSharedData.RevealDashboardsForGridsBackupsFolder
+            oREVEAL.PathToFolderForDashboardsTemplates = TorsatraSharedData.RevealDashboardsForGridsTemplatesFolder
             oREVEAL.Grid = oDGV
             oREVEAL.DashboardFromAppResource = oDashboardFromAppResource
             ' Only the text before the first "(" is used. For example, "Open Orders (42)" gives
@@ -859,7 +859,7 @@ Public Class InfraWinHelper
         End Try
     End Sub
     Public Shared Function CompletePathToCalculatedFieldsFileCommon(ControlToApplyFormulas As Control) As String
-        Return BmsSharedData.GridCalculatedFieldsFolder & "\" & ControlToApplyFormulas.Name & "_Formulas.xml"
+        Return TorsatraSharedData.GridCalculatedFieldsFolder & "\" & ControlToApplyFormulas.Name & "_Formulas.xml"
     End Function
 #End Region 'CONTROL WITH CALCULATED FIELDS
 
@@ -873,10 +873,10 @@ Public Class InfraWinHelper
             ' DGV_RESULTS keeps views per report. The folder is named from the grid text before
             ' "(", with special characters removed. Other grids use their Name as the folder.
             If DirectCast(oDGV, Control).Name = "DGV_RESULTS" Then
-                CorrectFolderPath = BmsSharedData.GridSmartViewsFolder & "\Audits\" &
+                CorrectFolderPath = TorsatraSharedData.GridSmartViewsFolder & "\Audits\" &
                     StringOperations.RemoveSpecialCharacters(DirectCast(oDGV, Control).Text.Split("("c)(0).Trim)
             Else
-                CorrectFolderPath = BmsSharedData.GridSmartViewsFolder & "\" & DirectCast(oDGV, Control).Name
+                CorrectFolderPath = TorsatraSharedData.GridSmartViewsFolder & "\" & DirectCast(oDGV, Control).Name
             End If
 
             If My.Computer.FileSystem.DirectoryExists(CorrectFolderPath) = False Then
@@ -1433,7 +1433,7 @@ Public Class InfraWinHelper
                     End If
                 Case "ToolCalculatedFields"   'Math Formula
                     Dim ow = New FFormulaBuilder()
-                    ow.CalculatedFieldsFolderPath = BmsSharedData.GridCalculatedFieldsFolder
+                    ow.CalculatedFieldsFolderPath = TorsatraSharedData.GridCalculatedFieldsFolder
                     ow.ControlToApplyFormulas = oDGV
                     ow.ShowDialog()
                     ' Formulas are reloaded from file whether or not the builder dialog was

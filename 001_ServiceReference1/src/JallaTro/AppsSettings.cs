@@ -1,0 +1,16 @@
+// Settings and licensing models shared with the settings control of part 002.
+namespace JallaTro.AppsSettings
+{
+    public class FinBoardSettings
+    {
+        public bool FinBoardDrillDownRestrictedByAccount { get; set; }
+        public bool FinBoardShareReporstAndAccGroupsAcrossDb { get; set; }
+    }
+}
+
+namespace JallaTro.Models.AppsControl
+{
+    public class LicensedModule
+    {
+    }
+}

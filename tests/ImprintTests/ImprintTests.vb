@@ -1,0 +1,384 @@
+' Tests of Imprint (ObnoRo): one short test a job, run through the program's own classes as Module1 joins them,
+' against the SQL Server stand-in holding the sample ERP database; plus the rules those jobs rest on.
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports JallaTro
+Imports ObnoRo
+
+Friend Module Imprint
+    Public Const Db As String = "ERPDEMO"
+    Private oServer As Process
+    Private oServerName As String
+
+    Public Function Stub(ParamArray parts() As String) As String
+        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until Directory.Exists(Path.Combine(d.FullName, "stubs"))
+            d = d.Parent
+        Loop
+        Return Path.Combine({d.FullName, "stubs"}.Concat(parts).ToArray())
+    End Function
+
+    ''' <summary>The SQL Server stand-in with the sample database, started once for the run.</summary>
+    Public Function ErpServer() As String
+        If oServer Is Nothing Then
+            Dim oData = Path.Combine(Path.GetTempPath(), "ImprintTests-erp")
+            Process.Start(New ProcessStartInfo("python3", $"""{Stub("sqlserver", "create_db.py")}"" ""{oData}"" {Db} --sample") With {.UseShellExecute = False}).WaitForExit()
+            Dim l As New TcpListener(IPAddress.Loopback, 0)
+            l.Start()
+            Dim oPort = CType(l.LocalEndpoint, IPEndPoint).Port
+            l.Stop()
+            oServer = Process.Start(New ProcessStartInfo("python3", $"""{Stub("sqlserver", "tds_server.py")}"" --data ""{oData}"" --port {oPort} --password sysadm") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim kill As EventHandler = Sub(s, e) If Not oServer.HasExited Then oServer.Kill()
+            AddHandler AppDomain.CurrentDomain.DomainUnload, kill
+            AddHandler AppDomain.CurrentDomain.ProcessExit, kill
+            oServer.StandardOutput.ReadLine()
+            oServerName = "127.0.0.1," & oPort
+        End If
+        Return oServerName
+    End Function
+
+    ''' <summary>Folders, connection, templates and licence outcome as Module1.Main leaves them; then the main window shown.</summary>
+    Public Function OpenReports(validated As Boolean) As FReports
+        TorsatraSharedData.InitializeFoldersAndConfigDb("Imprint", Path.Combine(Path.GetTempPath(), "ImprintTests", Guid.NewGuid.ToString("N")))
+        TorsatraSharedData.SqlServerName = ErpServer()
+        TorsatraSharedData.SqlDatabasesArray = {Db}
+        TorsatraSharedData.SysadmPassword = "sysadm"
+        ImprintSettings.BarcodeType = "QRBarcode"
+        With Global.ObnoRo.My.MySettings.Default
+            .ComboReportNamesText = ""
+            .ChkAutoRefresh = False
+            .LabelNumberOfCopies = 1
+            .CheckShowCommandLineDetailsChecked = False
+        End With
+        GetType(Module1).GetMethod("CopyReportTemplatesToRdlFolder", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        Module1.AppValidated = validated
+        Dim f As New FReports
+        f.Show()
+        MsgBoxCatcher.WaitFor(Function() f.ComboReportNames.Items.Count > 0)
+        Return f
+    End Function
+
+    Public Sub CloseReports(f As FReports)
+        GetType(FReports).GetMethod("StopSocketServer", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)
+        f.Close()
+    End Sub
+
+    Public Function Rdl(name As String) As String
+        Return Path.Combine(TorsatraSharedData.RdlFilesFolder, name & ".rdl")
+    End Function
+
+    Public Sub SelectTemplate(f As FReports, name As String)
+        f.ComboReportNames.Value = Rdl(name)
+    End Sub
+
+    Public Function RowCount(f As FReports) As Integer
+        Return f.DGV_IMPRINT_DOCS.Rows.FilteredInNonGroupByRowCount
+    End Function
+End Module
+
+Public Class ImprintJobs
+
+    <Fact> Public Sub Job01_02_FirstStartShowsSettingsSavesThemAndOpensTheMainWindow()
+        Dim oWork = Path.Combine(Path.GetTempPath(), "ImprintTests", "start-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(oWork)
+        Dim oOldDir = Environment.CurrentDirectory
+        Environment.CurrentDirectory = oWork
+        TorsatraSharedData.SqlServerName = Nothing
+        ImprintSettings.SqlServerName = Nothing
+        ImprintSettings.EncryptSysPwd = Nothing
+        ' The test host has no licence endpoint: the service counts as down, and a recent stored validation lets the app run.
+        ImprintSettings.LastLicenseValidatedDateEncrypted = EncryptXml.EncryptText(Date.Today.ToString, "YOUR-ENCRYPTION-PASSPHRASE")
+        Dim oSettingsSeen As Boolean, oTemplates As Integer, oDatabase As String = Nothing, oListening As Boolean
+        Try
+            Using c As New MsgBoxCatcher(
+                Sub(frm)
+                    Dim s = TryCast(frm, FSettings)
+                    If s IsNot Nothing AndAlso s.Visible AndAlso Not oSettingsSeen Then
+                        oSettingsSeen = True
+                        s.TbServerName.Text = ErpServer()
+                        s.TbDatabaseName.Text = Db
+                        s.TbSysadmPassword.Text = "sysadm"
+                        s.CmboBarcodeType.Text = "DataMatrix"
+                        s.BtnSaveChanges.PerformClick()
+                    End If
+                    Dim r = TryCast(frm, FReports)
+                    If r IsNot Nothing AndAlso r.ComboReportNames.Items.Count > 0 AndAlso r.Visible Then
+                        oTemplates = r.ComboReportNames.Items.Count
+                        oDatabase = r.CMBO_DATABASES.Text
+                        Using t As New TcpClient
+                            oListening = t.ConnectAsync("localhost", 23370).Wait(2000) AndAlso t.Connected
+                        End Using
+                        CloseReports(r)
+                    End If
+                End Sub)
+                Module1.Main()
+                Assert.True(oSettingsSeen)
+                Assert.Contains("The License Id was not validated", c.AllText)
+            End Using
+            Dim oConfig = Path.Combine(TorsatraSharedData.ConfigFilesFolder, "ImprintConfig.json")
+            Assert.True(File.Exists(oConfig))
+            Assert.DoesNotContain("sysadm", File.ReadAllText(oConfig))
+            Assert.Equal("sysadm", TorsatraSharedData.SysadmPassword)
+            Assert.Equal(Db, oDatabase)
+            Assert.Equal(4, oTemplates)
+            Assert.Equal(4, Directory.GetFiles(TorsatraSharedData.RdlFilesFolder, "*.rdl").Length)
+            Assert.True(File.Exists(Path.Combine(TorsatraSharedData.ConfigFilesFolder, "AppIcon.ico")))
+            Assert.True(oListening)
+            Assert.True(Module1.AppValidated)
+        Finally
+            Environment.CurrentDirectory = oOldDir
+        End Try
+    End Sub
+
+    <Fact> Public Sub Job02_03_SettingsShowStoredValuesAndTestTheConnection()
+        ImprintSettings.SqlServerName = ErpServer()
+        ImprintSettings.SqlDatabaseName = Db
+        ImprintSettings.EncryptSysPwd = EncryptXml.EncryptText("sysadm", "ENCRYPTION-KEY-PLACEHOLDER")
+        ImprintSettings.BarcodeType = "QRBarcode"
+        Using c As New MsgBoxCatcher, s As New FSettings
+            s.Show()
+            Assert.Equal("sysadm", s.TbSysadmPassword.Text)
+            Assert.Equal("QRBarcode", s.CmboBarcodeType.Text)
+            s.BtnTestConnectionToDb.PerformClick()
+            s.TbSysadmPassword.Text = "wrong"
+            s.BtnTestConnectionToDb.PerformClick()
+            s.TbServerName.Text = ""
+            s.BtnTestConnectionToDb.PerformClick()
+            Assert.Equal(3, c.Texts.Count)
+            Assert.Contains("Visual version: 9.0.8", c.Texts(0))
+            Assert.Contains("Error while testing connection", c.Texts(1))
+            Assert.Contains("The SQL Server Name missing", c.Texts(2))
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job05_06_TemplatesSwitchFilterLabelAndType()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                Assert.Equal("TORSATRA Imprint \ " & Db, f.Text)
+                Assert.Contains("Part identification label", f.ComboReportNames.Items.Cast(Of Infragistics.Win.ValueListItem).Select(Function(i) i.DisplayText))
+                For Each t In {"Part_Identification_Label|Part ID|False", "Location_Identification_Label|Location ID|False",
+                               "Part_Trace_By_Transaction_Date|Transactions since|True", "Part_Trace_By_Transaction_Id|Transaction ID|False"}
+                    Dim p = t.Split("|"c)
+                    SelectTemplate(f, p(0))
+                    Assert.Equal(p(1), f.LBL_FILTER.Text)
+                    Assert.Equal(CBool(p(2)), f.CalendarReportFilter.Visible)
+                    Assert.Equal(Not CBool(p(2)), f.TbReportFilter.Visible)
+                Next
+                Assert.Empty(c.Texts)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job07_RefreshIsBehindTheLicenceGate()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(False)
+            Try
+                SelectTemplate(f, "Part_Identification_Label")
+                f.BtnSearch.PerformClick()
+                Assert.Contains("has not being activated", c.AllText)
+                Assert.Equal(0, f.DGV_IMPRINT_DOCS.Rows.Count)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job07_11_RefreshListsDocumentsFormatted()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                SelectTemplate(f, "Part_Identification_Label")
+                f.BtnSearch.PerformClick()
+                Assert.Equal(4, RowCount(f))
+                Assert.Equal("Total rows: 4", f.Lbl_Tot_row_number_DGVs.Text)
+                Dim cols = f.DGV_IMPRINT_DOCS.DisplayLayout.Bands(0).Columns
+                Assert.Equal(0, cols("UNIQUE_ID").Header.VisiblePosition)
+                Assert.Equal(Color.Aqua, cols("UNIQUE_ID").CellAppearance.BackColor)
+                Assert.True(cols("DATA_FOR_GENERATING_BARCODE_IMAGE").Hidden)
+                f.CheckShowExtraColumns.Checked = True
+                Assert.False(cols("DATA_FOR_GENERATING_BARCODE_IMAGE").Hidden)
+                f.TbReportFilter.Value = "BRK-100"
+                f.BtnSearch.PerformClick()
+                Assert.Equal("Total rows: 1", f.Lbl_Tot_row_number_DGVs.Text)
+                SelectTemplate(f, "Part_Trace_By_Transaction_Date")
+                f.CalendarReportFilter.Value = New Date(2026, 2, 10)
+                f.BtnSearch.PerformClick()
+                Assert.Equal(4, RowCount(f))
+                SelectTemplate(f, "Part_Trace_By_Transaction_Id")
+                f.TbReportFilter.Value = "1003"
+                f.BtnSearch.PerformClick()
+                Assert.Equal(1, RowCount(f))
+                Assert.Empty(c.Texts)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job08_SelectingARowRendersItsLabelWithABarcode()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                SelectTemplate(f, "Location_Identification_Label")
+                f.BtnSearch.PerformClick()
+                f.DGV_IMPRINT_DOCS.ActiveRow = f.DGV_IMPRINT_DOCS.Rows(1)
+                Dim dt = CType(f.ReportViewer1.LocalReport.DataSources(0).Value, DataTable)
+                Assert.Equal(1, dt.Rows.Count)
+                Assert.Equal(f.DGV_IMPRINT_DOCS.Rows(1).Cells("UNIQUE_ID").Value, dt.Rows(0)("UNIQUE_ID"))
+                Dim png = CType(dt.Rows(0)("BARCODE_IMAGE"), Byte())
+                Assert.Equal(&H89, CInt(png(0)))
+                Assert.Equal("Labels", f.ReportViewer1.LocalReport.DataSources(0).Name)
+                Assert.Empty(c.Texts)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job08_TemplateWithoutUniqueIdColumnGivesAMessage()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                File.WriteAllText(Rdl("No_Id_Label"), File.ReadAllText(Rdl("Location_Identification_Label")).Replace("SELECT L.ID AS UNIQUE_ID,", "SELECT"))
+                f.ComboReportNames.Items.Add(Rdl("No_Id_Label"), "No id label")
+                SelectTemplate(f, "No_Id_Label")
+                f.BtnSearch.PerformClick()
+                f.DGV_IMPRINT_DOCS.ActiveRow = f.DGV_IMPRINT_DOCS.Rows(0)
+                Assert.Contains("does not have a field called 'UNIQUE_ID'", c.AllText)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job09_10_BadCopiesAndPageSettingsGiveMessages()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                SelectTemplate(f, "Part_Trace_By_Transaction_Id")
+                f.TB_NUMBER_OF_COPIES.Text = "two"
+                f.Btn_Print.PerformClick()
+                f.BtnReadPageSettings.PerformClick()
+                Assert.Equal(2, c.Texts.Count)
+                Assert.Contains("Error while printing label", c.Texts(0))
+                Assert.Contains("Page Settings:", c.Texts(1))
+                Assert.Contains("Landscape=True", c.Texts(1))
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job13_SocketCommandSwitchesTemplateFillsFilterAndLists()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                SelectTemplate(f, "Part_Identification_Label")
+                Using t As New TcpClient("localhost", 23370), w As New StreamWriter(t.GetStream())
+                    w.WriteLine("~report=" & Rdl("Location_Identification_Label") & "~id=SHIP")
+                End Using
+                Assert.True(MsgBoxCatcher.WaitFor(Function() RowCount(f) = 1))
+                Assert.Equal(Rdl("Location_Identification_Label"), f.ComboReportNames.Value)
+                Assert.Equal("SHIP", f.TbReportFilter.Text)
+                Assert.Empty(c.Texts)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job14_FunctioningPrinciplesTextComesFromTheFormResources()
+        Using f As New FFuncPples
+            Assert.Contains("UNIQUE_ID", f.UltraFormattedTextEditor1.Text)
+            Assert.Contains("23370", f.UltraFormattedTextEditor1.Text)
+            Assert.NotNull(f.Icon)
+        End Using
+    End Sub
+
+    <Fact> Public Sub Job17_ClosingRemembersPrinterCopiesTemplateAndCheckBoxes()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            SelectTemplate(f, "Location_Identification_Label")
+            f.TB_NUMBER_OF_COPIES.Text = "3"
+            f.ChkAutoRefresh.Checked = True
+            f.CheckShowCommandLineDetails.Checked = True
+            CloseReports(f)
+            With Global.ObnoRo.My.MySettings.Default
+                Assert.Equal(3, .LabelNumberOfCopies)
+                Assert.True(.ChkAutoRefresh)
+                Assert.True(.CheckShowCommandLineDetailsChecked)
+                Assert.Equal("Location identification label", .ComboReportNamesText)
+            End With
+        End Using
+    End Sub
+End Class
+
+Public Class ImprintRules
+
+    <Fact> Public Sub ATemplateNeedsExactlyTwoParameters()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                Dim x = File.ReadAllText(Rdl("Part_Identification_Label"))
+                Dim i = x.IndexOf("  <ReportParameter Name=""PART_ID""")
+                File.WriteAllText(Rdl("One_Param_Label"), x.Remove(i, x.IndexOf("</ReportParameter>", i) + 19 - i))
+                f.ComboReportNames.Items.Add(Rdl("One_Param_Label"), "One param label")
+                SelectTemplate(f, "One_Param_Label")
+                Assert.Contains("required number of parameters, which is 2", c.AllText)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub OnlyTemplatesInTheRdlFolderAreLoaded()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                Dim isIn = Function(p As String) CBool(GetType(FReports).GetMethod("IsInReportFolder", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {p}))
+                Dim oRdl = TorsatraSharedData.RdlFilesFolder
+                Assert.True(isIn(Rdl("Part_Identification_Label")))
+                Assert.False(isIn(oRdl & "2" & Path.DirectorySeparatorChar & "x.rdl"))
+                Assert.False(isIn(Path.Combine(oRdl, "..", "x.rdl")))
+
+                SelectTemplate(f, "Part_Identification_Label")
+                Dim oOutside = Path.Combine(Path.GetDirectoryName(oRdl), "Outside_Label.rdl")
+                File.Copy(Rdl("Part_Trace_By_Transaction_Date"), oOutside)
+                f.ComboReportNames.Items.Add(oOutside, "Outside label")
+                f.ComboReportNames.Value = oOutside
+                Assert.Equal(Rdl("Part_Identification_Label"), f.ReportViewer1.LocalReport.ReportPath)
+                Assert.Equal("Part ID", f.LBL_FILTER.Text)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
+    <Fact> Public Sub SocketMessagesParseIntoNameValuePairs()
+        Dim l = Module1.ParseCommandLineArgumentsMessageFromSocket("~report=C:\Rdl\A_Label.rdl~-id=BRK-100~/copies= 2 ~empty=~noequals")
+        Assert.Equal({"report", "id", "copies"}, l.Select(Function(p) p.Name).ToArray())
+        Assert.Equal({"C:\Rdl\A_Label.rdl", "BRK-100", "2"}, l.Select(Function(p) p.Value).ToArray())
+    End Sub
+
+    <Fact> Public Sub TheBarcodeColumnIsOptional()
+        Using c As New MsgBoxCatcher
+            Dim f = OpenReports(True)
+            Try
+                File.WriteAllText(Rdl("Plain_Label"), File.ReadAllText(Rdl("Part_Identification_Label")).Replace(" P.ID AS DATA_FOR_GENERATING_BARCODE_IMAGE,", ""))
+                f.ComboReportNames.Items.Add(Rdl("Plain_Label"), "Plain label")
+                SelectTemplate(f, "Plain_Label")
+                f.BtnSearch.PerformClick()
+                f.DGV_IMPRINT_DOCS.ActiveRow = f.DGV_IMPRINT_DOCS.Rows(0)
+                Dim dt = CType(f.ReportViewer1.LocalReport.DataSources(0).Value, DataTable)
+                Assert.False(dt.Columns.Contains("BARCODE_IMAGE"))
+                Assert.Empty(c.Texts)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+End Class
