@@ -4,7 +4,7 @@ cd "$(dirname "$0")/.."
 bash scripts/install.sh || exit 1
 dotnet build Imprint.sln -nologo -v q || exit 1
 dotnet build examples/LibraryExample/LibraryExample.vbproj -nologo -v q || exit 1
-export MONO_IOMAP=all
+export LANG=en_US.UTF-8 MONO_IOMAP=all PATH="$PWD/stubs/xdg-open:$PATH"
 RUNNER=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472)/xunit.console.exe
 log=$(mktemp)
 rc=0

@@ -590,7 +590,6 @@ Partial Class FReports
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6!, 13!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.AutoSize = true
         Me.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
         Me.BackColor = System.Drawing.Color.FromArgb(CType(CType(216,Byte),Integer), CType(CType(232,Byte),Integer), CType(CType(255,Byte),Integer))
         Me.BackgroundImageLayout = System.Windows.Forms.ImageLayout.None

@@ -32,6 +32,7 @@ Public Class FReports
             Next
 
             UltraStatusBar1.Panels(0).Text = "Ver: " & TorsatraSharedData.MainAppVersion.ToString
+            DGV_CMD_LINE_ARGS.Visible = CheckShowCommandLineDetails.Checked
             CalendarReportFilter.Value = Date.Now()
 
         Catch ex As Exception
@@ -202,7 +203,7 @@ Public Class FReports
             ' When a template name was saved, the combo's bound Text selects it. If that name no
             ' longer matches any item, Value is empty and ChangeReport stops at its File.Exists
             ' check.
-            If (IsNothing(My.Settings.ComboReportNamesText)) Then
+            If String.IsNullOrEmpty(My.Settings.ComboReportNamesText) Then
                 ComboReportNames.SelectedIndex = 0
             End If
             Call ChangeReport(CStr(ComboReportNames.Value))

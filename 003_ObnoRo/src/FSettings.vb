@@ -132,7 +132,7 @@ FROM            APPLICATION_GLOBAL
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
-        Process.Start("https://www.microsoft.com/en-us/download/details.aspx?id=53613")
+        DesktopOpener.Open("https://www.microsoft.com/en-us/download/details.aspx?id=53613")
     End Sub
 
 End Class

@@ -133,7 +133,7 @@ Module Module1
             ' The values from the file are only used when no server name was set in the meantime.
             If IsNothing(TorsatraSharedData.SqlServerName) Then
                 TorsatraSharedData.SqlServerName = ImprintSettings.SqlServerName
-                TorsatraSharedData.SqlDatabasesArray = {ImprintSettings.SqlDatabaseName}
+                TorsatraSharedData.SqlDatabasesArray = ImprintSettings.SqlDatabaseName.Split(","c).Select(Function(x) x.Trim).ToArray
                 TorsatraSharedData.SysadmPassword = EncryptXml.DecryptText(ImprintSettings.EncryptSysPwd, "ENCRYPTION-KEY-PLACEHOLDER")
             End If
         Catch ex As Exception

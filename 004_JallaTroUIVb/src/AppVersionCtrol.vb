@@ -1,10 +1,10 @@
+'Update check: compares the running app, the add-ons and the dashboards with the update containers' blobs and starts the download.
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Azure.Storage.Blobs
 Imports Azure.Storage.Blobs.Models
 Imports JallaTro
 
-'Update check: compares the running app, the add-ons and the dashboards with the update containers' blobs and starts the download.
 Public Class AppVersionCtrol
     Public Property oCALLING_FORM As Form
     Public Property oPromptForDownload As Boolean = True
@@ -55,9 +55,6 @@ Public Class AppVersionCtrol
         End Try
     End Sub
 
-    ''' <summary>
-    ''' The newest version among blobs named "[oMainAppName]_[version].zip"; Nothing when there is none.
-    ''' </summary>
     Friend Shared Function GetNewestMainAppVersion(oBlobNames As IEnumerable(Of String), oMainAppName As String, ByRef oNewestBlobName As String) As Version
         Dim oNewest As Version = Nothing
         For Each oName As String In oBlobNames
@@ -73,9 +70,6 @@ Public Class AppVersionCtrol
         Return oNewest
     End Function
 
-    ''' <summary>
-    ''' The blobs the download takes (add-ons and dashboards) that are missing from oFolder or newer there, as the download compares them.
-    ''' </summary>
     Friend Shared Function IsNewerThanLocalFile(oBlobName As String, oBlobLastModified As Date, oFolder As String) As Boolean
         If Not (oBlobName.StartsWith("BMSAddOn") Or oBlobName.EndsWith("rdash") Or oBlobName.EndsWith("dei") Or oBlobName.EndsWith("bsv")) Then Return False
         Dim oLocalFile As String = oFolder & "\" & oBlobName

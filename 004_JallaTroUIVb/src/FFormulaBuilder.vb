@@ -1,17 +1,17 @@
+'Formula builder: lists, adds, edits and deletes the calculated fields of one control and saves them to its formulas file.
 Imports System.IO
 Imports Infragistics.Win.UltraWinGrid
 
-'Formula builder: lists, adds, edits and deletes the calculated fields of one control and saves them to its formulas file.
 Public Class FFormulaBuilder
     Inherits Form
 
-    'Variables to be filled before load
     Public Property CalculatedFieldsFolderPath As String
     Public Property ControlToApplyFormulas As Control
 
     Private ReadOnly oDsFormulas As New DsFormulas
     Friend WithEvents DGV_FORMULAS As New DataGridView
     Friend WithEvents LST_COLUMNS As New ListBox
+    Friend WithEvents BtnAdd As New Button With {.Text = "Add", .Name = "BtnAdd"}
     Friend WithEvents BtnDelete As New Button With {.Text = "Delete", .Name = "BtnDelete"}
     Friend WithEvents BtnSave As New Button With {.Text = "Save", .Name = "BtnSave"}
     Friend WithEvents BtnCancel As New Button With {.Text = "Cancel", .Name = "BtnCancel", .DialogResult = DialogResult.Cancel}
@@ -20,12 +20,13 @@ Public Class FFormulaBuilder
     Public Sub New()
         Text = "Calculated Fields"
         Name = "FFormulaBuilder"
-        ClientSize = New Size(820, 360)
+        ClientSize = New Size(980, 360)
         StartPosition = FormStartPosition.CenterScreen
         CancelButton = BtnCancel
         DGV_FORMULAS.Dock = DockStyle.Fill
         DGV_FORMULAS.Name = "DGV_FORMULAS"
         DGV_FORMULAS.AutoGenerateColumns = False
+        DGV_FORMULAS.AllowUserToAddRows = False
         For Each oKey As String In {"FormulaName", "FormulaExpression", "Description", "DataType", "DecimalPlaces", "PositionInGrid"}
             Dim oColumn As DataGridViewColumn
             If oKey = "DataType" Then
@@ -45,7 +46,7 @@ Public Class FFormulaBuilder
         LST_COLUMNS.Name = "LST_COLUMNS"
         LBL_HELP.Text = "Double-click a column on the left to add it to the formula as [COLUMN], e.g. [ORDER_QTY] * [UNIT_PRICE]." & vbNewLine & "Data types: Percent, Decimal, Integer, Bit, Date."
         Dim oButtons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 34, .FlowDirection = FlowDirection.RightToLeft}
-        oButtons.Controls.AddRange({BtnCancel, BtnSave, BtnDelete})
+        oButtons.Controls.AddRange({BtnCancel, BtnSave, BtnDelete, BtnAdd})
         Controls.AddRange(New Control() {DGV_FORMULAS, LST_COLUMNS, LBL_HELP, oButtons})
     End Sub
 
@@ -67,14 +68,21 @@ Public Class FFormulaBuilder
     End Sub
 
     Private Sub LST_COLUMNS_DoubleClick(sender As Object, e As EventArgs) Handles LST_COLUMNS.DoubleClick
-        If LST_COLUMNS.SelectedItem Is Nothing OrElse DGV_FORMULAS.CurrentRow Is Nothing OrElse DGV_FORMULAS.CurrentRow.IsNewRow Then Exit Sub
+        If LST_COLUMNS.SelectedItem Is Nothing OrElse DGV_FORMULAS.CurrentRow Is Nothing Then Exit Sub
         DGV_FORMULAS.EndEdit()
         Dim oCell As DataGridViewCell = DGV_FORMULAS.CurrentRow.Cells("FormulaExpression")
         oCell.Value = oCell.Value.ToString & "[" & LST_COLUMNS.SelectedItem.ToString & "]"
     End Sub
 
+    Private Sub BtnAdd_Click(sender As Object, e As EventArgs) Handles BtnAdd.Click
+        DGV_FORMULAS.EndEdit()
+        oDsFormulas.Formulas.Rows.Add("FORMULA_" & (oDsFormulas.Formulas.Rows.Count + 1), "", "", "Decimal", 2, LST_COLUMNS.Items.Count)
+        DGV_FORMULAS.CurrentCell = DGV_FORMULAS.Rows(DGV_FORMULAS.Rows.Count - 1).Cells("FormulaName")
+        DGV_FORMULAS.BeginEdit(True)
+    End Sub
+
     Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
-        If DGV_FORMULAS.CurrentRow Is Nothing OrElse DGV_FORMULAS.CurrentRow.IsNewRow Then
+        If DGV_FORMULAS.CurrentRow Is Nothing Then
             MsgBox("Please select a formula and try again.", MsgBoxStyle.Information, "BMS365")
             Exit Sub
         End If

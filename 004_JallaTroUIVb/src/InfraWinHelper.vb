@@ -419,7 +419,7 @@ Public Class InfraWinHelper
                 If dlg.ShowDialog() = DialogResult.OK Then
                     Dim outputLocation As String = dlg.FileName
                     oUltraGridExcelExporter.Export(oDGV, outputLocation)
-                    Process.Start(outputLocation)
+                    DesktopOpener.Open(outputLocation)
                 End If
 
             Else
@@ -1725,7 +1725,7 @@ Public Class InfraWinHelper
             Dim oStringContent As String = "LSASTART" & vbCrLf & VMPROGRAM & "~" & DOC_ID
             ' The False argument overwrites the file, so only the latest request is kept.
             My.Computer.FileSystem.WriteAllText(oFolderPath & "\BMS.VMX", oStringContent, False, System.Text.Encoding.ASCII)
-            Process.Start(oFolderPath & "\BMS.VMX")
+            DesktopOpener.Open(oFolderPath & "\BMS.VMX")
         Catch ex As Exception
             MsgBox("Error while trying to open Visual link." & vbCrLf & ex.Message, MsgBoxStyle.Information, "BMS365")
         End Try

@@ -1,3 +1,5 @@
+'Example of the libraries: a grid formatted by InfraWinHelper (right-click it for the context-menu jobs), the logic
+'extender, grid layouts, print preview, the update check and the licence proxy. Argument: the data folder.
 Imports System.Configuration
 Imports BravoBex.LogicExtender
 Imports BravoBex.Settings_eBoard
@@ -5,12 +7,10 @@ Imports Infragistics.Win.UltraWinGrid
 Imports JallaTro
 Imports JallaTroUIVb
 
-'Example of the libraries: a grid formatted by InfraWinHelper (right-click it for the context-menu jobs), the logic
-'extender, grid layouts, print preview, the update check and the licence proxy. Argument: the data folder.
 Public Class FExample
     Inherits Form
 
-    Private WithEvents DGV_EXAMPLE_ORDERS As New UltraGrid With {.Name = "DGV_EXAMPLE_ORDERS", .Text = "Example Orders", .Dock = DockStyle.Fill}
+    Private ReadOnly DGV_EXAMPLE_ORDERS As New UltraGrid With {.Name = "DGV_EXAMPLE_ORDERS", .Text = "Example Orders", .Dock = DockStyle.Fill}
     Private ReadOnly LBL_ROWS As New Label With {.Name = "LBL_ROWS", .Dock = DockStyle.Bottom, .Height = 22}
     Private ReadOnly TOOLS As New ToolStrip With {.Dock = DockStyle.Top}
     Private oOrders As DataTable
@@ -18,7 +18,7 @@ Public Class FExample
     Public Shared Sub Main(args As String())
         Application.EnableVisualStyles()
         TorsatraSharedData.InitializeFoldersAndConfigDb("LibraryExample", If(args.Length > 0, args(0), "LibraryExampleData"))
-        Application.Run(New FExample)
+        Call New FExample().ShowDialog()
     End Sub
 
     Public Sub New()
@@ -85,7 +85,7 @@ Public Class FExample
             New ExtendedQuery With {.QueryDescripton = "Part description", .Caption = "Description", .IsActive = True, .StartingColumnPosition = 1,
                 .Query = "SELECT DESCRIPTION AS PART_DESCRIPTION FROM PART WHERE ID = @PART_ID", .BackGroundColor = Color.LightYellow},
             New ExtendedQuery With {.QueryDescripton = "List price", .Caption = "List Price", .IsActive = True, .StartingColumnPosition = 2,
-                .Query = "SELECT UNIT_PRICE AS LIST_PRICE FROM PART WHERE ID = @PART_ID", .FieldFormat = FieldFormat.MONEY2}}
+                .Query = "SELECT UNIT_PRICE FROM PART WHERE ID = @PART_ID", .FieldFormat = FieldFormat.MONEY2}}
         InfraWinHelper.AddInfoWithLogicExtenderCommon(oRules, oOrders, DGV_EXAMPLE_ORDERS, ConfigurationManager.ConnectionStrings("ExampleErp").ConnectionString, Nothing)
         InfraWinHelper.Format_DGV_AfterLogicExtender(DGV_EXAMPLE_ORDERS)
         UpdateRowCount()

@@ -230,13 +230,21 @@ def null_of(info):
     return b'\x00'
 
 
-def result_set(cursor, rows, decls):
+def source_decl(decls, name, sql):
+    """Declared type of a result column: by its name, else by the column it aliases ([table.]column AS name)."""
+    if name.upper() in decls:
+        return decls[name.upper()]
+    m = re.search(r'(?:\w+\.)?\[?(\w+)\]?\s+AS\s+[\["]?%s[\]"]?(?!\w)' % re.escape(name), sql, re.I)
+    return decls.get(m.group(1).upper()) if m else None
+
+
+def result_set(cursor, rows, decls, sql):
     names = [d[0] for d in cursor.description]
     cols = []
     meta = struct.pack('<H', len(names))
     for i, name in enumerate(names):
         values = [r[i] for r in rows]
-        kind = column_kind(values, decls().get(name.upper()) if all(v is None for v in values) else None)
+        kind = column_kind(values, source_decl(decls(), name, sql) if all(v is None for v in values) else None)
         info, enc = typeinfo(kind, values)
         cols.append((info, enc))
         meta += struct.pack('<IH', 0, 0x0009) + info + bv(name)
@@ -423,7 +431,7 @@ class Session(socketserver.BaseRequestHandler):
                 cur = self.conn.execute(top_to_limit(stmt), params)
                 if cur.description:
                     rows = cur.fetchall()
-                    parts.append((result_set(cur, rows, self.decls), 0x10, 0xC1, len(rows)))
+                    parts.append((result_set(cur, rows, self.decls, stmt), 0x10, 0xC1, len(rows)))
                 else:
                     cmd = {'INSERT': 0xC3, 'DELETE': 0xC4, 'UPDATE': 0xC5}.get((stmt.split() or [''])[0].upper(), 0)
                     parts.append((b'', 0x10 if cmd else 0, cmd, max(cur.rowcount, 0)))

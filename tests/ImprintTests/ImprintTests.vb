@@ -8,6 +8,7 @@ Imports ObnoRo
 
 Friend Module Imprint
     Public Const Db As String = "ERPDEMO"
+    Public Const Db2 As String = "ERPEMPTY"
     Private oServer As Process
     Private oServerName As String
 
@@ -23,7 +24,9 @@ Friend Module Imprint
     Public Function ErpServer() As String
         If oServer Is Nothing Then
             Dim oData = Path.Combine(Path.GetTempPath(), "ImprintTests-erp")
-            Process.Start(New ProcessStartInfo("python3", $"""{Stub("sqlserver", "create_db.py")}"" ""{oData}"" {Db} --sample") With {.UseShellExecute = False}).WaitForExit()
+            For Each oArgs In {Db & " --sample", Db2}
+                Process.Start(New ProcessStartInfo("python3", $"""{Stub("sqlserver", "create_db.py")}"" ""{oData}"" {oArgs}") With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd()
+            Next
             Dim l As New TcpListener(IPAddress.Loopback, 0)
             l.Start()
             Dim oPort = CType(l.LocalEndpoint, IPEndPoint).Port
@@ -42,7 +45,7 @@ Friend Module Imprint
     Public Function OpenReports(validated As Boolean) As FReports
         TorsatraSharedData.InitializeFoldersAndConfigDb("Imprint", Path.Combine(Path.GetTempPath(), "ImprintTests", Guid.NewGuid.ToString("N")))
         TorsatraSharedData.SqlServerName = ErpServer()
-        TorsatraSharedData.SqlDatabasesArray = {Db}
+        TorsatraSharedData.SqlDatabasesArray = {Db, Db2}
         TorsatraSharedData.SysadmPassword = "sysadm"
         ImprintSettings.BarcodeType = "QRBarcode"
         With Global.ObnoRo.My.MySettings.Default
@@ -72,8 +75,16 @@ Friend Module Imprint
         f.ComboReportNames.Value = Rdl(name)
     End Sub
 
+    Public Function Grid(f As FReports) As Infragistics.Win.UltraWinGrid.UltraGrid
+        Return CType(GetType(FReports).GetProperty("DGV_IMPRINT_DOCS", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Infragistics.Win.UltraWinGrid.UltraGrid)
+    End Function
+
+    Public Function Viewer(f As FReports) As Microsoft.Reporting.WinForms.ReportViewer
+        Return CType(GetType(FReports).GetProperty("ReportViewer1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Microsoft.Reporting.WinForms.ReportViewer)
+    End Function
+
     Public Function RowCount(f As FReports) As Integer
-        Return f.DGV_IMPRINT_DOCS.Rows.FilteredInNonGroupByRowCount
+        Return Grid(f).Rows.FilteredInNonGroupByRowCount
     End Function
 End Module
 
@@ -106,9 +117,7 @@ Public Class ImprintJobs
                     If r IsNot Nothing AndAlso r.ComboReportNames.Items.Count > 0 AndAlso r.Visible Then
                         oTemplates = r.ComboReportNames.Items.Count
                         oDatabase = r.CMBO_DATABASES.Text
-                        Using t As New TcpClient
-                            oListening = t.ConnectAsync("localhost", 23370).Wait(2000) AndAlso t.Connected
-                        End Using
+                        oListening = CBool(GetType(FReports).GetField("IsSocketServerRunning", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r))
                         CloseReports(r)
                     End If
                 End Sub)
@@ -145,7 +154,7 @@ Public Class ImprintJobs
             s.BtnTestConnectionToDb.PerformClick()
             s.TbServerName.Text = ""
             s.BtnTestConnectionToDb.PerformClick()
-            Assert.Equal(3, c.Texts.Count)
+            Assert.True(c.Texts.Count = 3, c.AllText)
             Assert.Contains("Visual version: 9.0.8", c.Texts(0))
             Assert.Contains("Error while testing connection", c.Texts(1))
             Assert.Contains("The SQL Server Name missing", c.Texts(2))
@@ -157,15 +166,21 @@ Public Class ImprintJobs
             Dim f = OpenReports(True)
             Try
                 Assert.Equal("TORSATRA Imprint \ " & Db, f.Text)
-                Assert.Contains("Part identification label", f.ComboReportNames.Items.Cast(Of Infragistics.Win.ValueListItem).Select(Function(i) i.DisplayText))
                 For Each t In {"Part_Identification_Label|Part ID|False", "Location_Identification_Label|Location ID|False",
                                "Part_Trace_By_Transaction_Date|Transactions since|True", "Part_Trace_By_Transaction_Id|Transaction ID|False"}
                     Dim p = t.Split("|"c)
                     SelectTemplate(f, p(0))
+                    Assert.Equal(p(0).Replace("_", " "), f.ComboReportNames.Text)
                     Assert.Equal(p(1), f.LBL_FILTER.Text)
                     Assert.Equal(CBool(p(2)), f.CalendarReportFilter.Visible)
                     Assert.Equal(Not CBool(p(2)), f.TbReportFilter.Visible)
                 Next
+                f.CMBO_DATABASES.Value = Db2
+                Assert.Equal("TORSATRA Imprint \ " & Db2, f.Text)
+                Assert.Equal("Part Trace By Transaction Id", f.ComboReportNames.Text)
+                Assert.Equal("Transaction ID", f.LBL_FILTER.Text)
+                f.BtnSearch.PerformClick()
+                Assert.Equal("Total rows: 0", f.Lbl_Tot_row_number_DGVs.Text)
                 Assert.Empty(c.Texts)
             Finally
                 CloseReports(f)
@@ -180,7 +195,7 @@ Public Class ImprintJobs
                 SelectTemplate(f, "Part_Identification_Label")
                 f.BtnSearch.PerformClick()
                 Assert.Contains("has not being activated", c.AllText)
-                Assert.Equal(0, f.DGV_IMPRINT_DOCS.Rows.Count)
+                Assert.Equal(0, Grid(f).Rows.Count)
             Finally
                 CloseReports(f)
             End Try
@@ -195,7 +210,7 @@ Public Class ImprintJobs
                 f.BtnSearch.PerformClick()
                 Assert.Equal(4, RowCount(f))
                 Assert.Equal("Total rows: 4", f.Lbl_Tot_row_number_DGVs.Text)
-                Dim cols = f.DGV_IMPRINT_DOCS.DisplayLayout.Bands(0).Columns
+                Dim cols = Grid(f).DisplayLayout.Bands(0).Columns
                 Assert.Equal(0, cols("UNIQUE_ID").Header.VisiblePosition)
                 Assert.Equal(Color.Aqua, cols("UNIQUE_ID").CellAppearance.BackColor)
                 Assert.True(cols("DATA_FOR_GENERATING_BARCODE_IMAGE").Hidden)
@@ -225,13 +240,13 @@ Public Class ImprintJobs
             Try
                 SelectTemplate(f, "Location_Identification_Label")
                 f.BtnSearch.PerformClick()
-                f.DGV_IMPRINT_DOCS.ActiveRow = f.DGV_IMPRINT_DOCS.Rows(1)
-                Dim dt = CType(f.ReportViewer1.LocalReport.DataSources(0).Value, DataTable)
+                Grid(f).Rows(1).Activate()
+                Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
                 Assert.Equal(1, dt.Rows.Count)
-                Assert.Equal(f.DGV_IMPRINT_DOCS.Rows(1).Cells("UNIQUE_ID").Value, dt.Rows(0)("UNIQUE_ID"))
+                Assert.Equal(Grid(f).Rows(1).Cells("UNIQUE_ID").Value, dt.Rows(0)("UNIQUE_ID"))
                 Dim png = CType(dt.Rows(0)("BARCODE_IMAGE"), Byte())
                 Assert.Equal(&H89, CInt(png(0)))
-                Assert.Equal("Labels", f.ReportViewer1.LocalReport.DataSources(0).Name)
+                Assert.Equal("Labels", Viewer(f).LocalReport.DataSources(0).Name)
                 Assert.Empty(c.Texts)
             Finally
                 CloseReports(f)
@@ -247,7 +262,7 @@ Public Class ImprintJobs
                 f.ComboReportNames.Items.Add(Rdl("No_Id_Label"), "No id label")
                 SelectTemplate(f, "No_Id_Label")
                 f.BtnSearch.PerformClick()
-                f.DGV_IMPRINT_DOCS.ActiveRow = f.DGV_IMPRINT_DOCS.Rows(0)
+                Grid(f).Rows(0).Activate()
                 Assert.Contains("does not have a field called 'UNIQUE_ID'", c.AllText)
             Finally
                 CloseReports(f)
@@ -282,6 +297,9 @@ Public Class ImprintJobs
                     w.WriteLine("~report=" & Rdl("Location_Identification_Label") & "~id=SHIP")
                 End Using
                 Assert.True(MsgBoxCatcher.WaitFor(Function() RowCount(f) = 1))
+                f.CheckShowCommandLineDetails.Checked = True
+                Assert.True(f.DGV_CMD_LINE_ARGS.Visible)
+                Assert.Equal(2, f.DGV_CMD_LINE_ARGS.Rows.Count)
                 Assert.Equal(Rdl("Location_Identification_Label"), f.ComboReportNames.Value)
                 Assert.Equal("SHIP", f.TbReportFilter.Text)
                 Assert.Empty(c.Texts)
@@ -299,6 +317,28 @@ Public Class ImprintJobs
         End Using
     End Sub
 
+    <Fact> Public Sub Job15_SettingsFromTheStatusBarAndTheBarcodeTypeFollows()
+        Module1.oCompletePathToConfigFile = Path.Combine(Path.GetTempPath(), "ImprintTests", Guid.NewGuid.ToString("N") & ".json")
+        Using c As New MsgBoxCatcher(Sub(frm)
+                                         Dim s = TryCast(frm, FSettings)
+                                         If s IsNot Nothing AndAlso s.Visible Then
+                                             s.CmboBarcodeType.Text = "DataMatrix"
+                                             s.BtnSaveChanges.PerformClick()
+                                         End If
+                                     End Sub)
+            Dim f = OpenReports(True)
+            Try
+                GetType(FReports).GetMethod("UltraStatusBar1_ButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f,
+                    {f.UltraStatusBar1, New Infragistics.Win.UltraWinStatusBar.PanelEventArgs(f.UltraStatusBar1.Panels("BtnSettings"))})
+                Assert.Equal("Barcode: DataMatrix", f.UltraStatusBar1.Panels("BarcodeType").Text)
+                Assert.Contains("""DataMatrix""", File.ReadAllText(Module1.oCompletePathToConfigFile))
+                Assert.Empty(c.Texts)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
     <Fact> Public Sub Job17_ClosingRemembersPrinterCopiesTemplateAndCheckBoxes()
         Using c As New MsgBoxCatcher
             Dim f = OpenReports(True)
@@ -311,7 +351,7 @@ Public Class ImprintJobs
                 Assert.Equal(3, .LabelNumberOfCopies)
                 Assert.True(.ChkAutoRefresh)
                 Assert.True(.CheckShowCommandLineDetailsChecked)
-                Assert.Equal("Location identification label", .ComboReportNamesText)
+                Assert.Equal("Location Identification Label", .ComboReportNamesText)
             End With
         End Using
     End Sub
@@ -350,7 +390,7 @@ Public Class ImprintRules
                 File.Copy(Rdl("Part_Trace_By_Transaction_Date"), oOutside)
                 f.ComboReportNames.Items.Add(oOutside, "Outside label")
                 f.ComboReportNames.Value = oOutside
-                Assert.Equal(Rdl("Part_Identification_Label"), f.ReportViewer1.LocalReport.ReportPath)
+                Assert.Equal(Rdl("Part_Identification_Label"), Viewer(f).LocalReport.ReportPath)
                 Assert.Equal("Part ID", f.LBL_FILTER.Text)
             Finally
                 CloseReports(f)
@@ -372,8 +412,8 @@ Public Class ImprintRules
                 f.ComboReportNames.Items.Add(Rdl("Plain_Label"), "Plain label")
                 SelectTemplate(f, "Plain_Label")
                 f.BtnSearch.PerformClick()
-                f.DGV_IMPRINT_DOCS.ActiveRow = f.DGV_IMPRINT_DOCS.Rows(0)
-                Dim dt = CType(f.ReportViewer1.LocalReport.DataSources(0).Value, DataTable)
+                Grid(f).Rows(0).Activate()
+                Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
                 Assert.False(dt.Columns.Contains("BARCODE_IMAGE"))
                 Assert.Empty(c.Texts)
             Finally

@@ -15,6 +15,9 @@ Public Class LibraryTests
     Private ReadOnly oForm As New Form With {.Width = 900, .Height = 400}
     Private ReadOnly oGrid As New UltraGrid With {.Name = "DGV_TEST_ORDERS", .Text = "Test Orders (8)", .Dock = DockStyle.Fill}
 
+    Private ReadOnly oPreviousApp As String = TorsatraSharedData.MainAppName
+    Private ReadOnly oPreviousFolder As String = TorsatraSharedData.MainAppFolder
+
     Public Sub New()
         TorsatraSharedData.InitializeFoldersAndConfigDb("LibraryTests", oFolder)
         oForm.Controls.Add(oGrid)
@@ -25,8 +28,42 @@ Public Class LibraryTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         oForm.Dispose()
+        If oPreviousFolder IsNot Nothing Then TorsatraSharedData.InitializeFoldersAndConfigDb(oPreviousApp, oPreviousFolder)
         Directory.Delete(oFolder, True)
     End Sub
+
+    Private Shared Function StubsFolder() As String
+        Dim oRoot As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until Directory.Exists(Path.Combine(oRoot, "stubs", "sqlserver"))
+            oRoot = Path.GetDirectoryName(oRoot.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return Path.Combine(oRoot, "stubs")
+    End Function
+
+    Private Shared Function FreePort() As Integer
+        Dim oListener As New TcpListener(Net.IPAddress.Loopback, 0)
+        oListener.Start()
+        FreePort = CType(oListener.LocalEndpoint, Net.IPEndPoint).Port
+        oListener.Stop()
+    End Function
+
+    Private Shared Function Run(oFile As String, oArgs As String, Optional oPort As Integer = 0) As Process
+        Run = Process.Start(New ProcessStartInfo(oFile, oArgs) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        If oPort = 0 Then
+            Run.WaitForExit()
+            Assert.Equal(0, Run.ExitCode)
+        Else
+            Assert.True(MsgBoxCatcher.WaitFor(Function()
+                                                  Try
+                                                      Using oClient As New TcpClient("127.0.0.1", oPort)
+                                                          Return True
+                                                      End Using
+                                                  Catch ex As SocketException
+                                                      Return False
+                                                  End Try
+                                              End Function, 20000))
+        End If
+    End Function
 
     Private Shared Function Orders() As DataTable
         Dim oTable As New DataTable("ORDERS")
@@ -48,12 +85,11 @@ Public Class LibraryTests
         Return oGrid.DisplayLayout.Bands(0).Columns(oKey)
     End Function
 
-    ' Right-clicks a cell (as DGV_MouseUp remembers it) and clicks a context-menu item.
     Private Sub ClickMenu(oItem As String, Optional oCell As UltraGridCell = Nothing)
+        Dim oMenu As ContextMenuStrip = oGrid.ContextMenuStrip
         GetType(InfraWinHelper).GetField("LastTouchedCellForContextMenu", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, oCell)
-        oGrid.ContextMenuStrip.Show(oGrid, New Point(5, 5))
-        oGrid.ContextMenuStrip.Items(oItem).PerformClick()
-        oGrid.ContextMenuStrip.Close()
+        GetType(ContextMenuStrip).GetMethod("SetSourceControl", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oMenu, {oGrid})
+        GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oMenu, {New ToolStripItemClickedEventArgs(oMenu.Items(oItem))})
         Application.DoEvents()
     End Sub
 
@@ -277,31 +313,15 @@ Public Class LibraryTests
 
     <Fact>
     Public Sub LogicExtender_AddsAColumnPerQueryFromTheSqlServerStandIn()
-        Dim oRoot As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(oRoot, "stubs", "sqlserver", "tds_server.py"))
-            oRoot = Path.GetDirectoryName(oRoot.TrimEnd(Path.DirectorySeparatorChar))
-        Loop
-        Dim oStubs As String = Path.Combine(oRoot, "stubs", "sqlserver")
+        Dim oStubs As String = Path.Combine(StubsFolder(), "sqlserver")
         Dim oData As String = Path.Combine(oFolder, "sql")
-        Process.Start("python3", """" & Path.Combine(oStubs, "create_db.py") & """ """ & oData & """ DEMO --sample").WaitForExit()
-        Dim oListener As New TcpListener(Net.IPAddress.Loopback, 0)
-        oListener.Start()
-        Dim oPort As Integer = CType(oListener.LocalEndpoint, Net.IPEndPoint).Port
-        oListener.Stop()
-        Dim oServer As Process = Process.Start("python3", """" & Path.Combine(oStubs, "tds_server.py") & """ --port " & oPort & " --data """ & oData & """")
+        Dim oPort As Integer = FreePort()
+        Run("python3", """" & Path.Combine(oStubs, "create_db.py") & """ """ & oData & """ DEMO --sample")
+        Dim oServer As Process = Run("python3", """" & Path.Combine(oStubs, "tds_server.py") & """ --port " & oPort & " --data """ & oData & """", oPort)
         Try
-            Assert.True(MsgBoxCatcher.WaitFor(Function()
-                                                  Try
-                                                      Using oClient As New TcpClient("127.0.0.1", oPort)
-                                                          Return True
-                                                      End Using
-                                                  Catch ex As SocketException
-                                                      Return False
-                                                  End Try
-                                              End Function, 10000))
             Dim oTable As DataTable = oGrid.DataSource
             Dim oRules As New List(Of ExtendedQuery) From {
-                New ExtendedQuery With {.Query = "SELECT UNIT_PRICE AS LIST_PRICE FROM PART WHERE ID = @PART_ID", .QueryDescripton = "Price", .IsActive = True, .StartingColumnPosition = 3,
+                New ExtendedQuery With {.Query = "SELECT UNIT_PRICE FROM PART WHERE ID = @PART_ID", .QueryDescripton = "Price", .IsActive = True, .StartingColumnPosition = 3,
                     .FieldFormat = BravoBex.Settings_eBoard.FieldFormat.MONEY2},
                 New ExtendedQuery With {.Query = "SELECT DESCRIPTION AS PART_DESCRIPTION FROM PART WHERE ID = @PART_ID", .QueryDescripton = "Text", .Caption = "Description", .IsActive = True, .StartingColumnPosition = 1}}
             Using oCatcher As New MsgBoxCatcher
@@ -310,11 +330,12 @@ Public Class LibraryTests
             End Using
             Assert.Equal("Mounting bracket, steel", oTable.Rows(0)("PART_DESCRIPTION"))
             Assert.Equal("Description", oTable.Columns("PART_DESCRIPTION").Caption)
-            Assert.Equal(0.12D, CDec(oTable.Rows(1)("LIST_PRICE")))
+            Assert.Equal(0.12D, oTable.Rows(1)("UNIT_PRICE"))
             Assert.True(IsDBNull(oTable.Rows(3)("PART_DESCRIPTION")))
             Assert.Equal(1, Column("PART_DESCRIPTION").Header.VisiblePosition)
-            Assert.Equal("C2", Column("LIST_PRICE").Format)
-            Assert.Equal(Activation.ActivateOnly, Column("LIST_PRICE").CellActivation)
+            Assert.Equal(GetType(Decimal), oTable.Columns("UNIT_PRICE").DataType)
+            Assert.Equal("C2", Column("UNIT_PRICE").Format)
+            Assert.Equal(Activation.ActivateOnly, Column("UNIT_PRICE").CellActivation)
         Finally
             oServer.Kill()
             oServer.WaitForExit()
@@ -353,5 +374,54 @@ Public Class LibraryTests
             oSettings("AzureContainerMainAppUpdateUrl") = oUrl
         End Try
         Assert.StartsWith("http://127.0.0.1:10000/devstoreaccount1/", oUrl)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateCheck_DownloadsFromAzurite_ThenNothingIsNewer()
+        Dim oAzurite As String = Path.Combine(StubsFolder(), "azurite")
+        Dim oPort As Integer = FreePort()
+        Dim oEndpoint As String = "http://127.0.0.1:" & oPort & "/devstoreaccount1"
+        Dim oServer As Process = Run(Path.Combine(oAzurite, "node_modules", ".bin", "azurite-blob"), "--blobHost 127.0.0.1 --blobPort " & oPort & " --location """ & Path.Combine(oFolder, "azurite") & """ --loose --skipApiVersionCheck --silent", oPort)
+        Dim oSettings = JallaTroUIVb.My.MySettings.Default
+        Dim oKeys As String() = {"AzureContainerMainAppUpdateUrl", "AzureContainerTrialAddOnsUpdateUrl", "AzureContainerRevealStdDashboardsUpdateUrl"}
+        Dim oUrls As String() = oKeys.Select(Function(k) CStr(oSettings(k))).ToArray
+        Try
+            Dim oFiles As String = Path.Combine(oFolder, "upload")
+            Directory.CreateDirectory(oFiles)
+            File.WriteAllText(Path.Combine(oFiles, "ReleaseNotes.txt"), "new version")
+            File.WriteAllText(Path.Combine(oFiles, "BMSAddOnTest.dll"), "add-on")
+            Run("python3", "-m zipfile -c """ & Path.Combine(oFiles, "app.zip") & """ """ & Path.Combine(oFiles, "ReleaseNotes.txt") & """")
+            For Each oBlob As String() In {({"mainapp-updates", "LibraryTests_1.0.zip", "ReleaseNotes.txt"}), ({"mainapp-updates", "LibraryTests_99.1.zip", "app.zip"}),
+                                           ({"trial-addons", "BMSAddOnTest.dll", "BMSAddOnTest.dll"}), ({"reveal-dashboards", "Sales.rdash", "ReleaseNotes.txt"})}
+                Run("python3", """" & Path.Combine(oAzurite, "put_blob.py") & """ " & oBlob(0) & " " & oBlob(1) & " """ & Path.Combine(oFiles, oBlob(2)) & """ --endpoint " & oEndpoint)
+            Next
+            For i As Integer = 0 To 2
+                oSettings(oKeys(i)) = oEndpoint & "/" & {"mainapp-updates", "trial-addons", "reveal-dashboards"}(i)
+            Next
+            Using oCatcher As New MsgBoxCatcher
+                Dim oAppVerCtrol As New AppVersionCtrol With {.oCALLING_FORM = oForm, .oPromptForDownload = False}
+                oAppVerCtrol.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
+                Assert.Contains("Please re-launch the app.", oCatcher.AllText)
+                Assert.DoesNotContain("Error", oCatcher.AllText)
+            End Using
+            Assert.Equal("new version", File.ReadAllText(Path.Combine(TorsatraSharedData.MainAppFolder, "ReleaseNotes.txt")))
+            Assert.True(File.Exists(Path.Combine(TorsatraSharedData.BackupsFolder, "LibraryTests_99.1.zip")))
+            Assert.True(File.Exists(Path.Combine(TorsatraSharedData.TrialAddOnsFolder, "BMSAddOnTest.dll")))
+            Assert.True(File.Exists(Path.Combine(TorsatraSharedData.RevealDashboardsForGridsTemplatesFolder, "Sales.rdash")))
+            Assert.False(oForm.Visible)
+
+            TorsatraSharedData.MainAppName = "NoSuchApp"
+            Using oCatcher As New MsgBoxCatcher
+                Dim oAppVerCtrol As New AppVersionCtrol With {.oCALLING_FORM = oForm}
+                oAppVerCtrol.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
+                Assert.Contains("You are running the latest version", oCatcher.AllText)
+            End Using
+        Finally
+            For i As Integer = 0 To 2
+                oSettings(oKeys(i)) = oUrls(i)
+            Next
+            oServer.Kill()
+            oServer.WaitForExit()
+        End Try
     End Sub
 End Class

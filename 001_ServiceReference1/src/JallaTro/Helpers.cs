@@ -1,6 +1,7 @@
-// Small shared helpers: file-name-safe text, time-stamped backups, column captions, progress messages.
+// Small shared helpers: file-name-safe text, time-stamped backups, column captions, progress messages, the desktop opener.
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using Humanizer;
@@ -47,5 +48,19 @@ namespace JallaTro
     {
         public int Percentage { get; set; }
         public string Msg { get; set; }
+    }
+
+    /// <summary>
+    /// Opens a file or URL with the desktop's default program. Mono's shell execute never reaches
+    /// the desktop opener on Linux, so there xdg-open is started directly.
+    /// </summary>
+    public static class DesktopOpener
+    {
+        public static Process Open(string target)
+        {
+            if (Environment.OSVersion.Platform != PlatformID.Unix) return Process.Start(target);
+            if (!target.Contains("://")) target = TorsatraSharedData.NativePath(target);
+            return Process.Start(new ProcessStartInfo("xdg-open", "\"" + target + "\"") { UseShellExecute = false });
+        }
     }
 }

@@ -32,6 +32,8 @@ namespace Infragistics.Win.UltraWinEditors
         }
         public void BeginInit() { }
         public void EndInit() => Apply();
+        // Mono's Binding throws on text that does not convert; .NET leaves the bound value as it was.
+        protected override void OnTextChanged(EventArgs e) { try { base.OnTextChanged(e); } catch (ArgumentException) when (DataBindings.Count > 0) { } }
     }
 
     public class UltraCheckEditor : CheckBox, ISupportInitialize

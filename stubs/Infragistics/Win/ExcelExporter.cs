@@ -91,14 +91,15 @@ namespace Infragistics.Win.UltraWinGrid.ExcelExport
             {
                 int c = cols.IndexOf(s.SourceColumn);
                 if (c < 0) continue;
-                var e = new SummaryCellExportingEventArgs(sheet, r, c, s.SummaryValue);
+                var sv = s.CopyValue();
+                var e = new SummaryCellExportingEventArgs(sheet, r, c, sv);
                 SummaryCellExporting?.Invoke(this, e);
                 if (e.Cancel) continue;
                 var cell = sheet.Rows[r].Cells[c];
-                cell.Value = s.SummaryValue.Value;
+                cell.Value = sv.Value;
                 cell.CellFormat.FormatString = formats[c];
                 cell.CellFormat.Font.Bold = ExcelDefaultableBoolean.True;
-                SummaryCellExported?.Invoke(this, new SummaryCellExportedEventArgs(sheet, r, c, s.SummaryValue));
+                SummaryCellExported?.Invoke(this, new SummaryCellExportedEventArgs(sheet, r, c, sv));
             }
             book.Save(fileName);
             return book;

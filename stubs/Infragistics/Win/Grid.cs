@@ -8,7 +8,6 @@ using System.Data;
 using System.Drawing;
 using System.Drawing.Printing;
 using System.Globalization;
-using System.IO;
 using System.Linq;
 using System.Text;
 using System.Windows.Forms;
@@ -28,7 +27,7 @@ namespace Infragistics.Win.UltraWinGrid
         UltraGridRow activeRow;
         UltraGridColumn activeColumn;
         UltraCalcManager calcManager;
-        bool dataDirty, pending;
+        bool dataDirty, pending, rightClick;
         int quiet;
 
         public UltraGrid()
@@ -99,7 +98,7 @@ namespace Infragistics.Win.UltraWinGrid
         }
 
         internal UltraGridBand Band => DisplayLayout.Bands[0];
-        internal IList<UltraGridRow> AllRows => all;
+        internal IList<UltraGridRow> AllRows { get { EnsureData(); return all; } }
         internal IList<UltraGridRow> ViewRows { get { EnsureData(); return view; } }
 
         void OnListChanged(object sender, ListChangedEventArgs e) => DataChanged();
@@ -110,8 +109,14 @@ namespace Infragistics.Win.UltraWinGrid
             if (IsHandleCreated && !pending)
             {
                 pending = true;
-                BeginInvoke(new Action(() => { pending = false; EnsureData(); }));
+                BeginInvoke(new Action(() => { pending = false; if (!IsDisposed) EnsureData(); }));
             }
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && bindingList != null) bindingList.ListChanged -= OnListChanged;
+            base.Dispose(disposing);
         }
 
         protected override void OnHandleCreated(EventArgs e)
@@ -128,6 +133,7 @@ namespace Infragistics.Win.UltraWinGrid
             var props = list == null ? new PropertyDescriptorCollection(null) : ListBindingHelper.GetListItemProperties(list);
             var table = (list as DataView ?? (list as BindingSource)?.List as DataView)?.Table;
             Band.Columns.Reconcile(props, p => table != null && table.Columns.Contains(p.Name) ? table.Columns[p.Name].Caption : p.DisplayName);
+            foreach (var c in Band.Columns.Items) c.Evaluator = null;
             var old = new Dictionary<object, UltraGridRow>();
             foreach (var r in all) old[Identity(r.ListObject)] = r;
             all.Clear();
@@ -145,12 +151,12 @@ namespace Infragistics.Win.UltraWinGrid
 
         static object Identity(object o) => o is DataRowView v ? v.Row : o ?? DBNull.Value;
 
-        // Sorts, filters and sums the rows, then shows them.
+        // Sorts, filters and sums the rows, then shows them. A pending edit is ended first, while its row is still at its place.
         internal void ApplyView()
         {
+            if (IsCurrentCellInEditMode && !EndEdit()) CancelEdit();
             if (dataDirty) { EnsureData(); return; }
             var band = Band;
-            IEnumerable<UltraGridRow> sorted = all.OrderBy(r => r.ListIndex);
             IOrderedEnumerable<UltraGridRow> ordered = null;
             foreach (var s in band.SortedColumns.Entries.Where(s => band.Columns.Contains(s.Column)))
             {
@@ -160,9 +166,9 @@ namespace Infragistics.Win.UltraWinGrid
                     ? (s.Descending ? all.OrderByDescending(r => r.Cells[col].Value, cmp) : all.OrderBy(r => r.Cells[col].Value, cmp))
                     : (s.Descending ? ordered.ThenByDescending(r => r.Cells[col].Value, cmp) : ordered.ThenBy(r => r.Cells[col].Value, cmp));
             }
-            var list2 = (ordered != null ? ordered.ThenBy(r => r.ListIndex) : sorted).ToList();
+            var rows2 = (ordered != null ? ordered.ThenBy(r => r.ListIndex) : all.OrderBy(r => r.ListIndex)).ToList();
             all.Clear();
-            all.AddRange(list2);
+            all.AddRange(rows2);
             view.Clear();
             for (int i = 0; i < all.Count; i++)
             {
@@ -445,6 +451,16 @@ namespace Infragistics.Win.UltraWinGrid
                 ClickCellButton?.Invoke(this, new CellEventArgs(view[e.RowIndex].Cells[col]));
             }
         }
+
+        // A right-click (the context menu) does not start editing the current cell.
+        protected override void OnMouseDown(MouseEventArgs e)
+        {
+            rightClick = e.Button == MouseButtons.Right;
+            try { base.OnMouseDown(e); } finally { rightClick = false; }
+        }
+
+        protected override bool SetCurrentCellAddressCore(int columnIndex, int rowIndex, bool setAnchorCellAddress, bool validateCurrentCell, bool throughMouseClick) =>
+            base.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick && !rightClick);
 
         protected override void OnColumnHeaderMouseClick(DataGridViewCellMouseEventArgs e)
         {

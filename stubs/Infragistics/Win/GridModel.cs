@@ -626,6 +626,15 @@ namespace Infragistics.Win.UltraWinGrid
         public Appearance Appearance { get; } = new Appearance();
         public Appearance GroupBySummaryValueAppearance { get; } = new Appearance();
         public DefaultableBoolean ShowCalculatingText { get; set; }
+
+        // A detached copy of the summary and its value, for handlers that must not change the grid's own settings.
+        internal SummaryValue CopyValue()
+        {
+            var s = new SummarySettings(band, Key, SummaryType, SourceColumn) { displayFormat = displayFormat, ShowCalculatingText = ShowCalculatingText };
+            s.SummaryValue.Value = SummaryValue.Value;
+            s.SummaryValue.Computed = SummaryValue.Computed;
+            return s.SummaryValue;
+        }
     }
 
     public class SummaryValue

@@ -10,6 +10,7 @@ namespace Infragistics.Win.Misc
         UIElementBorderStyle borderStyle;
         public UltraPanel() { SetStyle(ControlStyles.Selectable, false); Controls.Add(ClientArea); }
         public Panel ClientArea { get; } = new Panel { Dock = DockStyle.Fill };
+        protected override void OnSizeChanged(System.EventArgs e) { ClientArea.Bounds = DisplayRectangle; base.OnSizeChanged(e); }
         public UIElementBorderStyle BorderStyle
         {
             get => borderStyle;
