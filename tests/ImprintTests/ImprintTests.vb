@@ -245,7 +245,8 @@ Public Class ImprintJobs
                 Assert.Equal(1, dt.Rows.Count)
                 Assert.Equal(Grid(f).Rows(1).Cells("UNIQUE_ID").Value, dt.Rows(0)("UNIQUE_ID"))
                 Dim png = CType(dt.Rows(0)("BARCODE_IMAGE"), Byte())
-                Assert.Equal(&H89, CInt(png(0)))
+                Dim scanned = New ZXing.BarcodeReader().Decode(New Bitmap(New MemoryStream(png)))
+                Assert.Equal(CStr(dt.Rows(0)("DATA_FOR_GENERATING_BARCODE_IMAGE")), scanned.Text)
                 Assert.Equal("Labels", Viewer(f).LocalReport.DataSources(0).Name)
                 Assert.Empty(c.Texts)
             Finally
