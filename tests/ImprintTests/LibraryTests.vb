@@ -289,6 +289,31 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
+    Public Sub DoubleClickOnAPartIdCell_WritesTheRequestFileAndOpensIt()
+        InfraWinHelper.Format_DGV_and_Summaries_Common(oGrid, False)
+        Dim oLog As String = Path.Combine(oFolder, "opened.log")
+        Environment.SetEnvironmentVariable("OPENER_LOG", oLog)
+        Dim oColumn = oGrid.Columns.Cast(Of DataGridViewColumn).First(Function(c) CType(c.Tag, UltraGridColumn).Key = "PART_ID")
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oGrid, {New DataGridViewCellEventArgs(oColumn.Index, 0)})
+        Dim oRequest As String = Path.Combine(Application.LocalUserAppDataPath, "BMS.VMX")
+        Assert.Equal("LSASTART" & vbCrLf & "VMPLNWIN~BRK-100", File.ReadAllText(oRequest))
+        Assert.True(MsgBoxCatcher.WaitFor(Function() File.Exists(oLog)))
+        Assert.EndsWith(oRequest, File.ReadAllText(oLog).Trim)
+    End Sub
+
+    <Fact>
+    Public Sub ArrowAndEnterKeysMoveLikeExcel()
+        ' The formatting puts SITE_ID first; past the last column the right arrow goes on in the next row.
+        InfraWinHelper.Format_DGV_and_Summaries_Common(oGrid, True)
+        oGrid.Rows(0).Cells("UNIT_PRICE_QTY").Activate()
+        For Each oStep In {(Keys.Right, 1, "SITE_ID"), (Keys.Left, 0, "UNIT_PRICE_QTY"), (Keys.Down, 1, "UNIT_PRICE_QTY"), (Keys.Enter, 2, "UNIT_PRICE_QTY"), (Keys.Up, 1, "UNIT_PRICE_QTY")}
+            GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(oGrid, {New KeyEventArgs(oStep.Item1)})
+            Assert.Equal(oStep.Item2, oGrid.ActiveCell.Row.Index)
+            Assert.Equal(oStep.Item3, oGrid.ActiveCell.Column.Key)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub PrintPreview_PageSetup()
         InfraWinHelper.oDGV_For_Printing_Common = oGrid
         Dim oArgs As New CancelablePrintPreviewEventArgs(New PrintDocument)
