@@ -13,3 +13,10 @@ fi
 if [ ! -d stubs/azurite/node_modules ]; then
   (cd stubs/azurite && npm ci --no-audit --no-fund --silent)
 fi
+# The printer: a CUPS-PDF queue named PDF, so that printed labels end as PDF files (needs root).
+if [ "$(id -u)" = 0 ] && command -v lpadmin >/dev/null; then
+  lpstat -r 2>/dev/null | grep -q "is running" || cupsd
+  for i in $(seq 20); do lpstat -r 2>/dev/null | grep -q "is running" && break; sleep 0.5; done
+  lpstat -p PDF >/dev/null 2>&1 || lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null
+  lpadmin -d PDF
+fi

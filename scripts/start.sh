@@ -1,5 +1,5 @@
 #!/bin/bash
-# Starts the stand-ins (SQL Server, licence service, Azurite, a PDF printer) and then Imprint,
+# Starts the stand-ins (SQL Server, licence service, Azurite; install.sh sets up the PDF printer) and then Imprint,
 # or the library example with "start.sh example". Everything runs from the working folder run/.
 cd "$(dirname "$0")/.."
 ROOT=$PWD
@@ -20,12 +20,6 @@ if ! up 10000; then
   pids+=($(cat "$RUN/azurite/azurite-blob.pid"))
 fi
 for c in mainapp-updates trial-addons reveal-dashboards; do python3 stubs/azurite/put_blob.py $c >/dev/null; done
-# The printer: a CUPS-PDF queue, set up when running as root; printed labels end as PDF files.
-if [ "$(id -u)" = 0 ] && command -v lpadmin >/dev/null; then
-  pgrep -x cupsd >/dev/null || cupsd
-  lpstat -p PDF >/dev/null 2>&1 || lpadmin -p PDF -E -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd 2>/dev/null || lpadmin -p PDF -E -v cups-pdf:/ -m raw
-  lpadmin -d PDF
-fi
 for i in $(seq 50); do up 1433 && up 8731 && break; sleep 0.2; done
 export LANG=en_US.UTF-8 MONO_IOMAP=all PATH="$ROOT/stubs/xdg-open:$PATH" OPENER_LOG="$RUN/opened.log"
 cd "$RUN"
