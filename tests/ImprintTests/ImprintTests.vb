@@ -41,6 +41,23 @@ Friend Module Imprint
         Return oServerName
     End Function
 
+    ''' <summary>The licence stand-in on the port of the test's App.config, started unless one answers there already.</summary>
+    Public Sub LicenceServer()
+        Dim up As Func(Of Boolean) = Function()
+                                         Try
+                                             Using New TcpClient("127.0.0.1", 8731)
+                                             End Using
+                                             Return True
+                                         Catch ex As SocketException
+                                             Return False
+                                         End Try
+                                     End Function
+        If up() Then Exit Sub
+        Dim p = Process.Start(New ProcessStartInfo("python3", $"""{Stub("licence", "licence_server.py")}"" --port 8731") With {.UseShellExecute = False})
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub(s, e) If Not p.HasExited Then p.Kill()
+        Assert.True(MsgBoxCatcher.WaitFor(up))
+    End Sub
+
     ''' <summary>Folders, connection, templates and licence outcome as Module1.Main leaves them; then the main window shown.</summary>
     Public Function OpenReports(validated As Boolean) As FReports
         TorsatraSharedData.InitializeFoldersAndConfigDb("Imprint", Path.Combine(Path.GetTempPath(), "ImprintTests", Guid.NewGuid.ToString("N")))
@@ -98,8 +115,7 @@ Public Class ImprintJobs
         TorsatraSharedData.SqlServerName = Nothing
         ImprintSettings.SqlServerName = Nothing
         ImprintSettings.EncryptSysPwd = Nothing
-        ' The test host has no licence endpoint: the service counts as down, and a recent stored validation lets the app run.
-        ImprintSettings.LastLicenseValidatedDateEncrypted = EncryptXml.EncryptText(Date.Today.ToString, "YOUR-ENCRYPTION-PASSPHRASE")
+        LicenceServer()
         Dim oSettingsSeen As Boolean, oTemplates As Integer, oDatabase As String = Nothing, oListening As Boolean
         Try
             Using c As New MsgBoxCatcher(
@@ -123,7 +139,7 @@ Public Class ImprintJobs
                 End Sub)
                 Module1.Main()
                 Assert.True(oSettingsSeen)
-                Assert.Contains("The License Id was not validated", c.AllText)
+                Assert.Contains("This application is not active.", c.AllText)
             End Using
             Dim oConfig = Path.Combine(TorsatraSharedData.ConfigFilesFolder, "ImprintConfig.json")
             Assert.True(File.Exists(oConfig))
@@ -134,7 +150,7 @@ Public Class ImprintJobs
             Assert.Equal(4, Directory.GetFiles(TorsatraSharedData.RdlFilesFolder, "*.rdl").Length)
             Assert.True(File.Exists(Path.Combine(TorsatraSharedData.ConfigFilesFolder, "AppIcon.ico")))
             Assert.True(oListening)
-            Assert.True(Module1.AppValidated)
+            Assert.False(Module1.AppValidated)
         Finally
             Environment.CurrentDirectory = oOldDir
         End Try
