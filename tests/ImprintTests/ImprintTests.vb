@@ -115,6 +115,7 @@ Public Class ImprintJobs
         TorsatraSharedData.SqlServerName = Nothing
         ImprintSettings.SqlServerName = Nothing
         ImprintSettings.EncryptSysPwd = Nothing
+        Module1.AppValidated = False
         LicenceServer()
         Dim oSettingsSeen As Boolean, oTemplates As Integer, oDatabase As String = Nothing, oListening As Boolean
         Try
