@@ -106,40 +106,27 @@ namespace Infragistics.Documents.Excel
     {
         internal Worksheet(string name) { Name = name; }
         public string Name { get; }
-        public WorksheetRowCollection Rows { get; } = new WorksheetRowCollection();
+        public IndexedCollection<WorksheetRow> Rows { get; } = new IndexedCollection<WorksheetRow>();
     }
 
-    public class WorksheetRowCollection
+    // Rows of a sheet and cells of a row: made on first use, by index.
+    public class IndexedCollection<T> where T : new()
     {
-        internal readonly Dictionary<int, WorksheetRow> Items = new Dictionary<int, WorksheetRow>();
-        public WorksheetRow this[int index]
+        internal readonly Dictionary<int, T> Items = new Dictionary<int, T>();
+        public T this[int index]
         {
             get
             {
                 if (index < 0) throw new ArgumentOutOfRangeException(nameof(index));
-                if (!Items.TryGetValue(index, out var r)) Items[index] = r = new WorksheetRow();
-                return r;
+                if (!Items.TryGetValue(index, out var item)) Items[index] = item = new T();
+                return item;
             }
         }
     }
 
     public class WorksheetRow
     {
-        public WorksheetCellCollection Cells { get; } = new WorksheetCellCollection();
-    }
-
-    public class WorksheetCellCollection
-    {
-        internal readonly Dictionary<int, WorksheetCell> Items = new Dictionary<int, WorksheetCell>();
-        public WorksheetCell this[int index]
-        {
-            get
-            {
-                if (index < 0) throw new ArgumentOutOfRangeException(nameof(index));
-                if (!Items.TryGetValue(index, out var c)) Items[index] = c = new WorksheetCell();
-                return c;
-            }
-        }
+        public IndexedCollection<WorksheetCell> Cells { get; } = new IndexedCollection<WorksheetCell>();
     }
 
     public class WorksheetCell
