@@ -313,8 +313,12 @@ Public Class ImprintJobs
                 SelectTemplate(f, "Part_Identification_Label")
                 Using t As New TcpClient("localhost", 23370), w As New StreamWriter(t.GetStream())
                     w.WriteLine("~report=" & Rdl("Location_Identification_Label") & "~id=SHIP")
+                    w.Flush()
+                    ' The program closes the connection once it has handled the line on its own thread.
+                    Dim oEnd = t.GetStream().ReadAsync(New Byte(0) {}, 0, 1)
+                    Assert.True(MsgBoxCatcher.WaitFor(Function() oEnd.IsCompleted, 20000))
                 End Using
-                Assert.True(MsgBoxCatcher.WaitFor(Function() RowCount(f) = 1))
+                Assert.Equal(1, RowCount(f))
                 f.CheckShowCommandLineDetails.Checked = True
                 Assert.True(f.DGV_CMD_LINE_ARGS.Visible)
                 Assert.Equal(2, f.DGV_CMD_LINE_ARGS.Rows.Count)
