@@ -84,6 +84,18 @@ Friend Module Imprint
         f.Close()
     End Sub
 
+    ''' <summary>Runs the steps on the opened main window with a message-box catcher (given onForm for other modal forms), then closes the window.</summary>
+    Public Sub WithReports(validated As Boolean, steps As Action(Of FReports, MsgBoxCatcher), Optional onForm As Action(Of Form) = Nothing)
+        Using c As New MsgBoxCatcher(onForm)
+            Dim f = OpenReports(validated)
+            Try
+                steps(f, c)
+            Finally
+                CloseReports(f)
+            End Try
+        End Using
+    End Sub
+
     Public Function Rdl(name As String) As String
         Return Path.Combine(TorsatraSharedData.RdlFilesFolder, name & ".rdl")
     End Function
@@ -179,156 +191,121 @@ Public Class ImprintJobs
     End Sub
 
     <Fact> Public Sub Job05_06_TemplatesSwitchFilterLabelAndType()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                Assert.Equal("TORSATRA Imprint \ " & Db, f.Text)
-                For Each t In {"Part_Identification_Label|Part ID|False", "Location_Identification_Label|Location ID|False",
-                               "Part_Trace_By_Transaction_Date|Transactions since|True", "Part_Trace_By_Transaction_Id|Transaction ID|False"}
-                    Dim p = t.Split("|"c)
-                    SelectTemplate(f, p(0))
-                    Assert.Equal(p(0).Replace("_", " "), f.ComboReportNames.Text)
-                    Assert.Equal(p(1), f.LBL_FILTER.Text)
-                    Assert.Equal(CBool(p(2)), f.CalendarReportFilter.Visible)
-                    Assert.Equal(Not CBool(p(2)), f.TbReportFilter.Visible)
-                Next
-                f.CMBO_DATABASES.Value = Db2
-                Assert.Equal("TORSATRA Imprint \ " & Db2, f.Text)
-                Assert.Equal("Part Trace By Transaction Id", f.ComboReportNames.Text)
-                Assert.Equal("Transaction ID", f.LBL_FILTER.Text)
-                f.BtnSearch.PerformClick()
-                Assert.Equal("Total rows: 0", f.Lbl_Tot_row_number_DGVs.Text)
-                Assert.Empty(c.Texts)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              Assert.Equal("TORSATRA Imprint \ " & Db, f.Text)
+                              For Each t In {"Part_Identification_Label|Part ID|False", "Location_Identification_Label|Location ID|False",
+                                             "Part_Trace_By_Transaction_Date|Transactions since|True", "Part_Trace_By_Transaction_Id|Transaction ID|False"}
+                                  Dim p = t.Split("|"c)
+                                  SelectTemplate(f, p(0))
+                                  Assert.Equal(p(0).Replace("_", " "), f.ComboReportNames.Text)
+                                  Assert.Equal(p(1), f.LBL_FILTER.Text)
+                                  Assert.Equal(CBool(p(2)), f.CalendarReportFilter.Visible)
+                                  Assert.Equal(Not CBool(p(2)), f.TbReportFilter.Visible)
+                              Next
+                              f.CMBO_DATABASES.Value = Db2
+                              Assert.Equal("TORSATRA Imprint \ " & Db2, f.Text)
+                              Assert.Equal("Part Trace By Transaction Id", f.ComboReportNames.Text)
+                              Assert.Equal("Transaction ID", f.LBL_FILTER.Text)
+                              f.BtnSearch.PerformClick()
+                              Assert.Equal("Total rows: 0", f.Lbl_Tot_row_number_DGVs.Text)
+                              Assert.Empty(c.Texts)
+                          End Sub)
     End Sub
 
     <Fact> Public Sub Job07_RefreshIsBehindTheLicenceGate()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(False)
-            Try
-                SelectTemplate(f, "Part_Identification_Label")
-                f.BtnSearch.PerformClick()
-                Assert.Contains("has not being activated", c.AllText)
-                Assert.Equal(0, Grid(f).Rows.Count)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(False, Sub(f, c)
+                               SelectTemplate(f, "Part_Identification_Label")
+                               f.BtnSearch.PerformClick()
+                               Assert.Contains("has not being activated", c.AllText)
+                               Assert.Equal(0, Grid(f).Rows.Count)
+                           End Sub)
     End Sub
 
     <Fact> Public Sub Job07_11_RefreshListsDocumentsFormatted()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                SelectTemplate(f, "Part_Identification_Label")
-                f.BtnSearch.PerformClick()
-                Assert.Equal(4, RowCount(f))
-                Assert.Equal("Total rows: 4", f.Lbl_Tot_row_number_DGVs.Text)
-                Dim cols = Grid(f).DisplayLayout.Bands(0).Columns
-                Assert.Equal(0, cols("UNIQUE_ID").Header.VisiblePosition)
-                Assert.Equal(Color.Aqua, cols("UNIQUE_ID").CellAppearance.BackColor)
-                Assert.True(cols("DATA_FOR_GENERATING_BARCODE_IMAGE").Hidden)
-                f.CheckShowExtraColumns.Checked = True
-                Assert.False(cols("DATA_FOR_GENERATING_BARCODE_IMAGE").Hidden)
-                f.TbReportFilter.Value = "BRK-100"
-                f.BtnSearch.PerformClick()
-                Assert.Equal("Total rows: 1", f.Lbl_Tot_row_number_DGVs.Text)
-                SelectTemplate(f, "Part_Trace_By_Transaction_Date")
-                f.CalendarReportFilter.Value = New Date(2026, 2, 10)
-                f.BtnSearch.PerformClick()
-                Assert.Equal(4, RowCount(f))
-                SelectTemplate(f, "Part_Trace_By_Transaction_Id")
-                f.TbReportFilter.Value = "1003"
-                f.BtnSearch.PerformClick()
-                Assert.Equal(1, RowCount(f))
-                Assert.Empty(c.Texts)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              SelectTemplate(f, "Part_Identification_Label")
+                              f.BtnSearch.PerformClick()
+                              Assert.Equal(4, RowCount(f))
+                              Assert.Equal("Total rows: 4", f.Lbl_Tot_row_number_DGVs.Text)
+                              Dim cols = Grid(f).DisplayLayout.Bands(0).Columns
+                              Assert.Equal(0, cols("UNIQUE_ID").Header.VisiblePosition)
+                              Assert.Equal(Color.Aqua, cols("UNIQUE_ID").CellAppearance.BackColor)
+                              Assert.True(cols("DATA_FOR_GENERATING_BARCODE_IMAGE").Hidden)
+                              f.CheckShowExtraColumns.Checked = True
+                              Assert.False(cols("DATA_FOR_GENERATING_BARCODE_IMAGE").Hidden)
+                              f.TbReportFilter.Value = "BRK-100"
+                              f.BtnSearch.PerformClick()
+                              Assert.Equal("Total rows: 1", f.Lbl_Tot_row_number_DGVs.Text)
+                              SelectTemplate(f, "Part_Trace_By_Transaction_Date")
+                              f.CalendarReportFilter.Value = New Date(2026, 2, 10)
+                              f.BtnSearch.PerformClick()
+                              Assert.Equal(4, RowCount(f))
+                              SelectTemplate(f, "Part_Trace_By_Transaction_Id")
+                              f.TbReportFilter.Value = "1003"
+                              f.BtnSearch.PerformClick()
+                              Assert.Equal(1, RowCount(f))
+                              Assert.Empty(c.Texts)
+                          End Sub)
     End Sub
 
     <Fact> Public Sub Job08_SelectingARowRendersItsLabelWithABarcode()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                SelectTemplate(f, "Location_Identification_Label")
-                f.BtnSearch.PerformClick()
-                Grid(f).Rows(1).Activate()
-                Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
-                Assert.Equal(1, dt.Rows.Count)
-                Assert.Equal(Grid(f).Rows(1).Cells("UNIQUE_ID").Value, dt.Rows(0)("UNIQUE_ID"))
-                Dim png = CType(dt.Rows(0)("BARCODE_IMAGE"), Byte())
-                Dim scanned = New ZXing.BarcodeReader().Decode(New Bitmap(New MemoryStream(png)))
-                Assert.Equal(CStr(dt.Rows(0)("DATA_FOR_GENERATING_BARCODE_IMAGE")), scanned.Text)
-                Assert.Equal("Labels", Viewer(f).LocalReport.DataSources(0).Name)
-                Assert.Empty(c.Texts)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              SelectTemplate(f, "Location_Identification_Label")
+                              f.BtnSearch.PerformClick()
+                              Grid(f).Rows(1).Activate()
+                              Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
+                              Assert.Equal(1, dt.Rows.Count)
+                              Assert.Equal(Grid(f).Rows(1).Cells("UNIQUE_ID").Value, dt.Rows(0)("UNIQUE_ID"))
+                              Dim png = CType(dt.Rows(0)("BARCODE_IMAGE"), Byte())
+                              Dim scanned = New ZXing.BarcodeReader().Decode(New Bitmap(New MemoryStream(png)))
+                              Assert.Equal(CStr(dt.Rows(0)("DATA_FOR_GENERATING_BARCODE_IMAGE")), scanned.Text)
+                              Assert.Equal("Labels", Viewer(f).LocalReport.DataSources(0).Name)
+                              Assert.Empty(c.Texts)
+                          End Sub)
     End Sub
 
     <Fact> Public Sub Job08_TemplateWithoutUniqueIdColumnGivesAMessage()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                File.WriteAllText(Rdl("No_Id_Label"), File.ReadAllText(Rdl("Location_Identification_Label")).Replace("SELECT L.ID AS UNIQUE_ID,", "SELECT"))
-                f.ComboReportNames.Items.Add(Rdl("No_Id_Label"), "No id label")
-                SelectTemplate(f, "No_Id_Label")
-                f.BtnSearch.PerformClick()
-                Grid(f).Rows(0).Activate()
-                Assert.Contains("does not have a field called 'UNIQUE_ID'", c.AllText)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              File.WriteAllText(Rdl("No_Id_Label"), File.ReadAllText(Rdl("Location_Identification_Label")).Replace("SELECT L.ID AS UNIQUE_ID,", "SELECT"))
+                              f.ComboReportNames.Items.Add(Rdl("No_Id_Label"), "No id label")
+                              SelectTemplate(f, "No_Id_Label")
+                              f.BtnSearch.PerformClick()
+                              Grid(f).Rows(0).Activate()
+                              Assert.Contains("does not have a field called 'UNIQUE_ID'", c.AllText)
+                          End Sub)
     End Sub
 
     <Fact> Public Sub Job09_10_BadCopiesAndPageSettingsGiveMessages()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                SelectTemplate(f, "Part_Trace_By_Transaction_Id")
-                f.TB_NUMBER_OF_COPIES.Text = "two"
-                f.Btn_Print.PerformClick()
-                f.BtnReadPageSettings.PerformClick()
-                Assert.Equal(2, c.Texts.Count)
-                Assert.Contains("Error while printing label", c.Texts(0))
-                Assert.Contains("Page Settings:", c.Texts(1))
-                Assert.Contains("Landscape=True", c.Texts(1))
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              SelectTemplate(f, "Part_Trace_By_Transaction_Id")
+                              f.TB_NUMBER_OF_COPIES.Text = "two"
+                              f.Btn_Print.PerformClick()
+                              f.BtnReadPageSettings.PerformClick()
+                              Assert.Equal(2, c.Texts.Count)
+                              Assert.Contains("Error while printing label", c.Texts(0))
+                              Assert.Contains("Page Settings:", c.Texts(1))
+                              Assert.Contains("Landscape=True", c.Texts(1))
+                          End Sub)
     End Sub
 
     <Fact> Public Sub Job13_SocketCommandSwitchesTemplateFillsFilterAndLists()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                SelectTemplate(f, "Part_Identification_Label")
-                Using t As New TcpClient("localhost", 23370), w As New StreamWriter(t.GetStream())
-                    w.WriteLine("~report=" & Rdl("Location_Identification_Label") & "~id=SHIP")
-                    w.Flush()
-                    ' The program closes the connection once it has handled the line on its own thread.
-                    Dim oEnd = t.GetStream().ReadAsync(New Byte(0) {}, 0, 1)
-                    Assert.True(MsgBoxCatcher.WaitFor(Function() oEnd.IsCompleted, 20000))
-                End Using
-                Assert.Equal(1, RowCount(f))
-                f.CheckShowCommandLineDetails.Checked = True
-                Assert.True(f.DGV_CMD_LINE_ARGS.Visible)
-                Assert.Equal(2, f.DGV_CMD_LINE_ARGS.Rows.Count)
-                Assert.Equal(Rdl("Location_Identification_Label"), f.ComboReportNames.Value)
-                Assert.Equal("SHIP", f.TbReportFilter.Text)
-                Assert.Empty(c.Texts)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              SelectTemplate(f, "Part_Identification_Label")
+                              Using t As New TcpClient("localhost", 23370), w As New StreamWriter(t.GetStream())
+                                  w.WriteLine("~report=" & Rdl("Location_Identification_Label") & "~id=SHIP")
+                                  w.Flush()
+                                  ' The program closes the connection once it has handled the line on its own thread.
+                                  Dim oEnd = t.GetStream().ReadAsync(New Byte(0) {}, 0, 1)
+                                  Assert.True(MsgBoxCatcher.WaitFor(Function() oEnd.IsCompleted, 20000))
+                              End Using
+                              Assert.Equal(1, RowCount(f))
+                              f.CheckShowCommandLineDetails.Checked = True
+                              Assert.True(f.DGV_CMD_LINE_ARGS.Visible)
+                              Assert.Equal(2, f.DGV_CMD_LINE_ARGS.Rows.Count)
+                              Assert.Equal(Rdl("Location_Identification_Label"), f.ComboReportNames.Value)
+                              Assert.Equal("SHIP", f.TbReportFilter.Text)
+                              Assert.Empty(c.Texts)
+                          End Sub)
     End Sub
 
     <Fact> Public Sub Job14_FunctioningPrinciplesTextComesFromTheFormResources()
@@ -341,24 +318,20 @@ Public Class ImprintJobs
 
     <Fact> Public Sub Job15_SettingsFromTheStatusBarAndTheBarcodeTypeFollows()
         Module1.oCompletePathToConfigFile = Path.Combine(Path.GetTempPath(), "ImprintTests", Guid.NewGuid.ToString("N") & ".json")
-        Using c As New MsgBoxCatcher(Sub(frm)
-                                         Dim s = TryCast(frm, FSettings)
-                                         If s IsNot Nothing AndAlso s.Visible Then
-                                             s.CmboBarcodeType.Text = "DataMatrix"
-                                             s.BtnSaveChanges.PerformClick()
-                                         End If
-                                     End Sub)
-            Dim f = OpenReports(True)
-            Try
-                GetType(FReports).GetMethod("UltraStatusBar1_ButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f,
-                    {f.UltraStatusBar1, New Infragistics.Win.UltraWinStatusBar.PanelEventArgs(f.UltraStatusBar1.Panels("BtnSettings"))})
-                Assert.Equal("Barcode: DataMatrix", f.UltraStatusBar1.Panels("BarcodeType").Text)
-                Assert.Contains("""DataMatrix""", File.ReadAllText(Module1.oCompletePathToConfigFile))
-                Assert.Empty(c.Texts)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        Dim saveDataMatrix As Action(Of Form) = Sub(frm)
+                                                    Dim s = TryCast(frm, FSettings)
+                                                    If s IsNot Nothing AndAlso s.Visible Then
+                                                        s.CmboBarcodeType.Text = "DataMatrix"
+                                                        s.BtnSaveChanges.PerformClick()
+                                                    End If
+                                                End Sub
+        WithReports(True, Sub(f, c)
+                              GetType(FReports).GetMethod("UltraStatusBar1_ButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f,
+                                  {f.UltraStatusBar1, New Infragistics.Win.UltraWinStatusBar.PanelEventArgs(f.UltraStatusBar1.Panels("BtnSettings"))})
+                              Assert.Equal("Barcode: DataMatrix", f.UltraStatusBar1.Panels("BarcodeType").Text)
+                              Assert.Contains("""DataMatrix""", File.ReadAllText(Module1.oCompletePathToConfigFile))
+                              Assert.Empty(c.Texts)
+                          End Sub, saveDataMatrix)
     End Sub
 
     <Fact> Public Sub Job17_ClosingRemembersPrinterCopiesTemplateAndCheckBoxes()
@@ -382,42 +355,32 @@ End Class
 Public Class ImprintRules
 
     <Fact> Public Sub ATemplateNeedsExactlyTwoParameters()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                Dim x = File.ReadAllText(Rdl("Part_Identification_Label"))
-                Dim i = x.IndexOf("  <ReportParameter Name=""PART_ID""")
-                File.WriteAllText(Rdl("One_Param_Label"), x.Remove(i, x.IndexOf("</ReportParameter>", i) + 19 - i))
-                f.ComboReportNames.Items.Add(Rdl("One_Param_Label"), "One param label")
-                SelectTemplate(f, "One_Param_Label")
-                Assert.Contains("required number of parameters, which is 2", c.AllText)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              Dim x = File.ReadAllText(Rdl("Part_Identification_Label"))
+                              Dim i = x.IndexOf("  <ReportParameter Name=""PART_ID""")
+                              File.WriteAllText(Rdl("One_Param_Label"), x.Remove(i, x.IndexOf("</ReportParameter>", i) + 19 - i))
+                              f.ComboReportNames.Items.Add(Rdl("One_Param_Label"), "One param label")
+                              SelectTemplate(f, "One_Param_Label")
+                              Assert.Contains("required number of parameters, which is 2", c.AllText)
+                          End Sub)
     End Sub
 
     <Fact> Public Sub OnlyTemplatesInTheRdlFolderAreLoaded()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                Dim isIn = Function(p As String) CBool(GetType(FReports).GetMethod("IsInReportFolder", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {p}))
-                Dim oRdl = TorsatraSharedData.RdlFilesFolder
-                Assert.True(isIn(Rdl("Part_Identification_Label")))
-                Assert.False(isIn(oRdl & "2" & Path.DirectorySeparatorChar & "x.rdl"))
-                Assert.False(isIn(Path.Combine(oRdl, "..", "x.rdl")))
+        WithReports(True, Sub(f, c)
+                              Dim isIn = Function(p As String) CBool(GetType(FReports).GetMethod("IsInReportFolder", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {p}))
+                              Dim oRdl = TorsatraSharedData.RdlFilesFolder
+                              Assert.True(isIn(Rdl("Part_Identification_Label")))
+                              Assert.False(isIn(oRdl & "2" & Path.DirectorySeparatorChar & "x.rdl"))
+                              Assert.False(isIn(Path.Combine(oRdl, "..", "x.rdl")))
 
-                SelectTemplate(f, "Part_Identification_Label")
-                Dim oOutside = Path.Combine(Path.GetDirectoryName(oRdl), "Outside_Label.rdl")
-                File.Copy(Rdl("Part_Trace_By_Transaction_Date"), oOutside)
-                f.ComboReportNames.Items.Add(oOutside, "Outside label")
-                f.ComboReportNames.Value = oOutside
-                Assert.Equal(Rdl("Part_Identification_Label"), Viewer(f).LocalReport.ReportPath)
-                Assert.Equal("Part ID", f.LBL_FILTER.Text)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+                              SelectTemplate(f, "Part_Identification_Label")
+                              Dim oOutside = Path.Combine(Path.GetDirectoryName(oRdl), "Outside_Label.rdl")
+                              File.Copy(Rdl("Part_Trace_By_Transaction_Date"), oOutside)
+                              f.ComboReportNames.Items.Add(oOutside, "Outside label")
+                              f.ComboReportNames.Value = oOutside
+                              Assert.Equal(Rdl("Part_Identification_Label"), Viewer(f).LocalReport.ReportPath)
+                              Assert.Equal("Part ID", f.LBL_FILTER.Text)
+                          End Sub)
     End Sub
 
     <Fact> Public Sub SocketMessagesParseIntoNameValuePairs()
@@ -427,20 +390,15 @@ Public Class ImprintRules
     End Sub
 
     <Fact> Public Sub TheBarcodeColumnIsOptional()
-        Using c As New MsgBoxCatcher
-            Dim f = OpenReports(True)
-            Try
-                File.WriteAllText(Rdl("Plain_Label"), File.ReadAllText(Rdl("Part_Identification_Label")).Replace(" P.ID AS DATA_FOR_GENERATING_BARCODE_IMAGE,", ""))
-                f.ComboReportNames.Items.Add(Rdl("Plain_Label"), "Plain label")
-                SelectTemplate(f, "Plain_Label")
-                f.BtnSearch.PerformClick()
-                Grid(f).Rows(0).Activate()
-                Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
-                Assert.False(dt.Columns.Contains("BARCODE_IMAGE"))
-                Assert.Empty(c.Texts)
-            Finally
-                CloseReports(f)
-            End Try
-        End Using
+        WithReports(True, Sub(f, c)
+                              File.WriteAllText(Rdl("Plain_Label"), File.ReadAllText(Rdl("Part_Identification_Label")).Replace(" P.ID AS DATA_FOR_GENERATING_BARCODE_IMAGE,", ""))
+                              f.ComboReportNames.Items.Add(Rdl("Plain_Label"), "Plain label")
+                              SelectTemplate(f, "Plain_Label")
+                              f.BtnSearch.PerformClick()
+                              Grid(f).Rows(0).Activate()
+                              Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
+                              Assert.False(dt.Columns.Contains("BARCODE_IMAGE"))
+                              Assert.Empty(c.Texts)
+                          End Sub)
     End Sub
 End Class
