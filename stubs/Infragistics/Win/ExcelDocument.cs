@@ -19,12 +19,6 @@ namespace Infragistics.Documents.Excel
         public static CellFill CreateSolidFill(Color color) => new CellFill(color);
     }
 
-    public interface IWorkbookFont
-    {
-        ExcelDefaultableBoolean Bold { get; set; }
-        Color ColorInfo { get; set; }
-    }
-
     public interface IWorksheetCellFormat
     {
         CellBorderLineStyle BottomBorderStyle { get; set; }
@@ -32,11 +26,11 @@ namespace Infragistics.Documents.Excel
         CellBorderLineStyle LeftBorderStyle { get; set; }
         CellBorderLineStyle RightBorderStyle { get; set; }
         CellFill Fill { get; set; }
-        IWorkbookFont Font { get; }
+        WorkbookFont Font { get; }
         string FormatString { get; set; }
     }
 
-    class WorkbookFont : IWorkbookFont
+    public class WorkbookFont
     {
         public ExcelDefaultableBoolean Bold { get; set; }
         public Color ColorInfo { get; set; }
@@ -49,7 +43,7 @@ namespace Infragistics.Documents.Excel
         public CellBorderLineStyle LeftBorderStyle { get; set; }
         public CellBorderLineStyle RightBorderStyle { get; set; }
         public CellFill Fill { get; set; }
-        public IWorkbookFont Font { get; } = new WorkbookFont();
+        public WorkbookFont Font { get; } = new WorkbookFont();
         public string FormatString { get; set; }
     }
 
