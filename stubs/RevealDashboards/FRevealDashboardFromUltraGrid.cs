@@ -43,8 +43,8 @@ namespace BmsRevealDashboards.UI
             {
                 var columns = Grid.DisplayLayout.Bands[0].Columns.Where(c => !c.Hidden).OrderBy(c => c.Header.VisiblePosition).ToList();
                 foreach (UltraGridColumn column in columns) table.Columns.Add(column.Key, typeof(object));
-                foreach (UltraGridRow row in Grid.Rows)
-                    if (!row.IsFilteredOut) table.Rows.Add(columns.Select(c => row.Cells[c].Value ?? DBNull.Value).ToArray());
+                foreach (UltraGridRow row in Grid.ViewRows)
+                    table.Rows.Add(columns.Select(c => row.Cells[c].Value ?? DBNull.Value).ToArray());
             }
             rows.DataSource = table;
             title.Text = DashboardTitle + " (" + table.Rows.Count + " rows)";

@@ -145,16 +145,21 @@ Public Class LibraryTests
     <Fact>
     Public Sub GroupBy_ExpandCollapse_AndGroupCount()
         InfraWinHelper.Format_DGV_and_Summaries_Common(oGrid, False)
+        Dim oShown As DataGridView = oGrid
         Using oCatcher As New MsgBoxCatcher
             ClickMenu("ToolGroupBySelectedColumn", oGrid.Rows(0).Cells("SITE_ID"))
-            Assert.Equal(1, oGrid.DisplayLayout.Bands(0).SortedColumns.Count)
-            ClickMenu("ToolCollapseAllGroups")
-            ClickMenu("ToolExpandAllGroups")
             Dim oText As String = ""
             InfraWinHelper.GetDgvRowCount_Common2(oText, "Orders", oGrid, True)
-            Assert.StartsWith("Orders (4) - Groups (", oText)
+            Assert.Equal("Orders (4) - Groups (2)", oText)
+            Assert.Equal(2, oGrid.Rows.Cast(Of UltraGridRow).Count(Function(r) r.IsGroupByRow))
+            Assert.Equal(6, oShown.Rows.Count)
+            ClickMenu("ToolCollapseAllGroups")
+            Assert.Equal(2, oShown.Rows.Count)
+            ClickMenu("ToolExpandAllGroups")
+            Assert.Equal(6, oShown.Rows.Count)
             ClickMenu("ToolClearGroupByColumns")
-            Assert.Equal(0, oGrid.DisplayLayout.Bands(0).SortedColumns.Count)
+            Assert.Equal(4, oShown.Rows.Count)
+            Assert.False(oGrid.Rows(0).IsGroupByRow)
             Assert.Empty(oCatcher.Texts)
         End Using
     End Sub

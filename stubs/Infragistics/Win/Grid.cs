@@ -22,6 +22,9 @@ namespace Infragistics.Win.UltraWinGrid
         IBindingList bindingList;
         readonly List<UltraGridRow> all = new List<UltraGridRow>();
         readonly List<UltraGridRow> view = new List<UltraGridRow>();
+        // The top-level rows (the group-by rows while grouped) and the rows as shown (group lines and the rows of expanded groups).
+        readonly List<UltraGridRow> top = new List<UltraGridRow>();
+        readonly List<UltraGridRow> display = new List<UltraGridRow>();
         readonly RowsCollection rows;
         readonly Dictionary<Appearance, Font> fonts = new Dictionary<Appearance, Font>();
         UltraGridRow activeRow;
@@ -82,7 +85,7 @@ namespace Infragistics.Win.UltraWinGrid
             get
             {
                 EnsureData();
-                return activeRow == null || activeColumn == null || activeColumn.Band == null ? null : activeRow.Cells[activeColumn];
+                return activeRow == null || activeRow.IsGroupByRow || activeColumn == null || activeColumn.Band == null ? null : activeRow.Cells[activeColumn];
             }
         }
 
@@ -92,7 +95,7 @@ namespace Infragistics.Win.UltraWinGrid
             {
                 var cells = new List<UltraGridCell>();
                 foreach (DataGridViewCell c in SelectedCells)
-                    if (c.RowIndex >= 0 && c.RowIndex < view.Count && ColumnAt(c.ColumnIndex) != null) cells.Add(view[c.RowIndex].Cells[ColumnAt(c.ColumnIndex)]);
+                    if (DataRowAt(c.RowIndex) != null && ColumnAt(c.ColumnIndex) != null) cells.Add(display[c.RowIndex].Cells[ColumnAt(c.ColumnIndex)]);
                 return new Selected(cells);
             }
         }
@@ -100,6 +103,9 @@ namespace Infragistics.Win.UltraWinGrid
         internal UltraGridBand Band => DisplayLayout.Bands[0];
         internal IList<UltraGridRow> AllRows { get { EnsureData(); return all; } }
         internal IList<UltraGridRow> ViewRows { get { EnsureData(); return view; } }
+        internal IList<UltraGridRow> TopRows { get { EnsureData(); return top; } }
+
+        UltraGridRow DataRowAt(int index) => index >= 0 && index < display.Count && !display[index].IsGroupByRow ? display[index] : null;
 
         void OnListChanged(object sender, ListChangedEventArgs e) => DataChanged();
 
@@ -158,7 +164,7 @@ namespace Infragistics.Win.UltraWinGrid
             if (dataDirty) { EnsureData(); return; }
             var band = Band;
             IOrderedEnumerable<UltraGridRow> ordered = null;
-            foreach (var s in band.SortedColumns.Entries.Where(s => band.Columns.Contains(s.Column)))
+            foreach (var s in band.SortedColumns.Entries.Where(s => band.Columns.Contains(s.Column)).OrderBy(s => !s.GroupBy))
             {
                 var col = s.Column;
                 var cmp = Comparer<object>.Create((a, b) => Values.Compare(a, b));
@@ -176,6 +182,9 @@ namespace Infragistics.Win.UltraWinGrid
                 all[i].IsFilteredOut = !band.ColumnFilters.Passes(all[i]);
                 if (!all[i].IsFilteredOut) view.Add(all[i]);
             }
+            var groupBy = band.SortedColumns.Entries.Where(s => s.GroupBy && band.Columns.Contains(s.Column)).Select(s => s.Column).ToList();
+            top.Clear();
+            top.AddRange(groupBy.Count == 0 ? all : Group(view, groupBy, 0));
             foreach (var s in band.Summaries)
             {
                 object sum = view.Sum(r => Numeric(r.Cells[s.SourceColumn].Value));
@@ -188,6 +197,51 @@ namespace Infragistics.Win.UltraWinGrid
                 }
             }
             RefreshDisplay();
+        }
+
+        // One group-by row per value of the level's column, in the rows' sorted order, over the next level's groups or the data rows.
+        List<UltraGridRow> Group(List<UltraGridRow> rows, List<UltraGridColumn> columns, int level)
+        {
+            var groups = new List<UltraGridRow>();
+            foreach (var r in rows)
+            {
+                var v = r.Cells[columns[level]].Value;
+                var g = groups.LastOrDefault();
+                if (g == null || !Values.Equal(g.GroupValue, v, true))
+                    groups.Add(g = new UltraGridRow(this) { GroupColumn = columns[level], GroupValue = v, Level = level, Children = new List<UltraGridRow>(), Index = groups.Count });
+                g.Children.Add(r);
+            }
+            foreach (var g in groups)
+            {
+                g.ItemCount = g.Children.Count;
+                if (level + 1 < columns.Count) g.Children = Group(g.Children, columns, level + 1);
+            }
+            return groups;
+        }
+
+        internal void Expand(bool expanded, bool recursive)
+        {
+            EnsureData();
+            SetExpanded(top, expanded, recursive);
+            RefreshDisplay();
+        }
+
+        static void SetExpanded(List<UltraGridRow> rows, bool expanded, bool recursive)
+        {
+            foreach (var g in rows.Where(r => r.IsGroupByRow))
+            {
+                g.Expanded = expanded;
+                if (recursive) SetExpanded(g.Children, expanded, true);
+            }
+        }
+
+        void AddShown(List<UltraGridRow> rows)
+        {
+            foreach (var r in rows)
+            {
+                display.Add(r);
+                if (r.IsGroupByRow && r.Expanded) AddShown(r.Children);
+            }
         }
 
         static decimal Numeric(object v)
@@ -215,14 +269,16 @@ namespace Infragistics.Win.UltraWinGrid
         // Sets the row count (data rows and the summary row) and puts the current cell back on the active row.
         void ShowRows()
         {
-            int n = view.Count + (SummaryRowShown ? 1 : 0);
+            display.Clear();
+            if (top.Any(r => r.IsGroupByRow)) AddShown(top); else display.AddRange(view);
+            int n = display.Count + (SummaryRowShown ? 1 : 0);
             if (base.Rows.Count != n) { RowCount = 0; RowCount = n; }
             RestoreCurrentCell();
         }
 
         void RestoreCurrentCell()
         {
-            int ri = activeRow == null ? -1 : view.IndexOf(activeRow);
+            int ri = activeRow == null ? -1 : display.IndexOf(activeRow);
             if (ri < 0) activeRow = null;
             var dc = activeColumn?.Dgv != null && activeColumn.Dgv.Visible && activeColumn.Dgv.DataGridView == this ? activeColumn.Dgv : FirstVisibleColumn();
             var target = ri < 0 || dc == null ? null : base.Rows[ri].Cells[dc.Index];
@@ -349,8 +405,9 @@ namespace Infragistics.Win.UltraWinGrid
             base.OnCellValueNeeded(e);
             var col = ColumnAt(e.ColumnIndex);
             if (col == null || e.RowIndex < 0) return;
-            if (e.RowIndex >= view.Count) { e.Value = col.Dgv is DataGridViewTextBoxColumn ? SummaryText(col) : null; return; }
-            var cell = view[e.RowIndex].Cells[col];
+            if (e.RowIndex >= display.Count) { e.Value = col.Dgv is DataGridViewTextBoxColumn ? SummaryText(col) : null; return; }
+            if (display[e.RowIndex].IsGroupByRow) return;
+            var cell = display[e.RowIndex].Cells[col];
             var v = cell.Value;
             if (col.Dgv is DataGridViewImageColumn) e.Value = cell.Image();
             else if (col.Dgv is DataGridViewCheckBoxColumn) e.Value = v is bool b && b;
@@ -361,7 +418,7 @@ namespace Infragistics.Win.UltraWinGrid
         {
             base.OnCellValuePushed(e);
             var col = ColumnAt(e.ColumnIndex);
-            if (col != null && e.RowIndex >= 0 && e.RowIndex < view.Count) view[e.RowIndex].Cells[col].Value = e.Value;
+            if (col != null && DataRowAt(e.RowIndex) != null) display[e.RowIndex].Cells[col].Value = e.Value;
         }
 
         protected override void OnCellFormatting(DataGridViewCellFormattingEventArgs e)
@@ -369,7 +426,7 @@ namespace Infragistics.Win.UltraWinGrid
             var col = ColumnAt(e.ColumnIndex);
             if (col != null && e.RowIndex >= 0)
             {
-                if (e.RowIndex >= view.Count)
+                if (e.RowIndex >= display.Count)
                 {
                     e.CellStyle.BackColor = Color.Gainsboro;
                     e.CellStyle.Alignment = DataGridViewContentAlignment.MiddleRight;
@@ -377,9 +434,9 @@ namespace Infragistics.Win.UltraWinGrid
                     e.CellStyle.Font = bold;
                     e.FormattingApplied = e.Value is string;
                 }
-                else
+                else if (!display[e.RowIndex].IsGroupByRow)
                 {
-                    var row = view[e.RowIndex];
+                    var row = display[e.RowIndex];
                     var value = row.Cells[col].Value;
                     ApplyAppearance(col.CellAppearanceIfAny, e.CellStyle);
                     ApplyAppearance(col.ValueBasedAppearance?.Resolve(value), e.CellStyle);
@@ -399,6 +456,23 @@ namespace Infragistics.Win.UltraWinGrid
             base.OnCellFormatting(e);
         }
 
+        // A group-by row is one line across the grid: the column's caption, the value and the number of its rows.
+        protected override void OnRowPostPaint(DataGridViewRowPostPaintEventArgs e)
+        {
+            base.OnRowPostPaint(e);
+            if (e.RowIndex >= display.Count || !display[e.RowIndex].IsGroupByRow) return;
+            var g = display[e.RowIndex];
+            var a = DisplayLayout.Override.GroupByRowAppearance;
+            int left = e.RowBounds.Left + (RowHeadersVisible ? RowHeadersWidth : 0);
+            var r = new Rectangle(left, e.RowBounds.Top, Math.Max(e.RowBounds.Right, ClientSize.Width) - left, e.RowBounds.Height - 1);
+            if (!fonts.TryGetValue(a, out var font)) fonts[a] = font = a.FontData.ToFont(Font);
+            using (var back = new SolidBrush(a.BackColor.IsEmpty ? SystemColors.Control : a.BackColor)) e.Graphics.FillRectangle(back, r);
+            if (g == activeRow) e.Graphics.DrawRectangle(SystemPens.Highlight, r);
+            var text = new string(' ', 4 * g.Level) + (g.Expanded ? "- " : "+ ") + g.GroupColumn.Header.Caption + ": " + FormatValue(g.GroupColumn, g.GroupValue)
+                + " (" + g.ItemCount + (g.ItemCount == 1 ? " item)" : " items)");
+            TextRenderer.DrawText(e.Graphics, text, font, r, a.ForeColor.IsEmpty ? SystemColors.ControlText : a.ForeColor, TextFormatFlags.Left | TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
+        }
+
         protected override void OnCurrentCellChanged(EventArgs e)
         {
             base.OnCurrentCellChanged(e);
@@ -406,7 +480,7 @@ namespace Infragistics.Win.UltraWinGrid
             var cc = CurrentCell;
             if (cc == null) return;
             activeColumn = ColumnAt(cc.ColumnIndex) ?? activeColumn;
-            var row = cc.RowIndex >= 0 && cc.RowIndex < view.Count ? view[cc.RowIndex] : null;
+            var row = cc.RowIndex >= 0 && cc.RowIndex < display.Count ? display[cc.RowIndex] : null;
             if (row != null && row != activeRow)
             {
                 activeRow = row;
@@ -418,7 +492,7 @@ namespace Infragistics.Win.UltraWinGrid
         internal bool Activate(UltraGridRow row, UltraGridColumn col)
         {
             EnsureData();
-            int ri = view.IndexOf(row);
+            int ri = display.IndexOf(row);
             var dc = col?.Dgv != null && col.Dgv.DataGridView == this && col.Dgv.Visible ? col.Dgv : FirstVisibleColumn();
             if (col != null) activeColumn = col;
             if (ri >= 0 && dc != null)
@@ -437,18 +511,18 @@ namespace Infragistics.Win.UltraWinGrid
         {
             base.OnCellDoubleClick(e);
             var col = ColumnAt(e.ColumnIndex);
-            if (col != null && e.RowIndex >= 0 && e.RowIndex < view.Count)
-                DoubleClickCell?.Invoke(this, new DoubleClickCellEventArgs(view[e.RowIndex].Cells[col]));
+            if (col != null && DataRowAt(e.RowIndex) != null)
+                DoubleClickCell?.Invoke(this, new DoubleClickCellEventArgs(display[e.RowIndex].Cells[col]));
         }
 
         protected override void OnCellContentClick(DataGridViewCellEventArgs e)
         {
             base.OnCellContentClick(e);
             var col = ColumnAt(e.ColumnIndex);
-            if (col != null && col.Style == ColumnStyle.Button && e.RowIndex >= 0 && e.RowIndex < view.Count)
+            if (col != null && col.Style == ColumnStyle.Button && DataRowAt(e.RowIndex) != null)
             {
-                Activate(view[e.RowIndex], col);
-                ClickCellButton?.Invoke(this, new CellEventArgs(view[e.RowIndex].Cells[col]));
+                Activate(display[e.RowIndex], col);
+                ClickCellButton?.Invoke(this, new CellEventArgs(display[e.RowIndex].Cells[col]));
             }
         }
 
@@ -524,15 +598,15 @@ namespace Infragistics.Win.UltraWinGrid
         bool Move(int dr, int dc)
         {
             var cols = Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).OrderBy(c => c.DisplayIndex).ToList();
-            if (view.Count == 0 || cols.Count == 0) return false;
+            if (display.Count == 0 || cols.Count == 0) return false;
             var cc = CurrentCell;
-            int r = cc == null || cc.RowIndex >= view.Count ? 0 : cc.RowIndex;
+            int r = cc == null || cc.RowIndex >= display.Count ? 0 : cc.RowIndex;
             int ci = cc == null ? 0 : Math.Max(0, cols.IndexOf(Columns[cc.ColumnIndex]));
             if (cc != null)
             {
-                if (dr != 0) r = Math.Max(0, Math.Min(view.Count - 1, r + dr));
+                if (dr != 0) r = Math.Max(0, Math.Min(display.Count - 1, r + dr));
                 ci += dc;
-                if (ci >= cols.Count) { if (r < view.Count - 1) { r++; ci = 0; } else ci = cols.Count - 1; }
+                if (ci >= cols.Count) { if (r < display.Count - 1) { r++; ci = 0; } else ci = cols.Count - 1; }
                 if (ci < 0) { if (r > 0) { r--; ci = cols.Count - 1; } else ci = 0; }
             }
             CurrentCell = base.Rows[r].Cells[cols[ci].Index];
@@ -542,8 +616,8 @@ namespace Infragistics.Win.UltraWinGrid
         bool Copy()
         {
             EndEdit();
-            var cells = SelectedCells.Cast<DataGridViewCell>().Where(c => c.RowIndex >= 0 && c.RowIndex < view.Count && ColumnAt(c.ColumnIndex) != null).ToList();
-            if (cells.Count == 0 && CurrentCell != null && CurrentCell.RowIndex < view.Count) cells.Add(CurrentCell);
+            var cells = SelectedCells.Cast<DataGridViewCell>().Where(c => DataRowAt(c.RowIndex) != null && ColumnAt(c.ColumnIndex) != null).ToList();
+            if (cells.Count == 0 && CurrentCell != null && DataRowAt(CurrentCell.RowIndex) != null) cells.Add(CurrentCell);
             if (cells.Count == 0) return false;
             var rowIdx = cells.Select(c => c.RowIndex).Distinct().OrderBy(i => i).ToList();
             var cols = cells.Select(c => Columns[c.ColumnIndex]).Distinct().OrderBy(c => c.DisplayIndex).ToList();
@@ -552,7 +626,7 @@ namespace Infragistics.Win.UltraWinGrid
             if (cells.Count > 1 && DisplayLayout.Override.AllowMultiCellOperations == AllowMultiCellOperation.CopyWithHeaders)
                 sb.Append(string.Join("\t", cols.Select(c => c.HeaderText))).Append("\r\n");
             foreach (var r in rowIdx)
-                sb.Append(string.Join("\t", cols.Select(c => set.Contains((long)r << 20 | (long)c.Index) ? FormatValue((UltraGridColumn)c.Tag, view[r].Cells[(UltraGridColumn)c.Tag].Value) : ""))).Append("\r\n");
+                sb.Append(string.Join("\t", cols.Select(c => set.Contains((long)r << 20 | (long)c.Index) ? FormatValue((UltraGridColumn)c.Tag, display[r].Cells[(UltraGridColumn)c.Tag].Value) : ""))).Append("\r\n");
             Clipboard.SetText(sb.ToString().TrimEnd('\r', '\n'));
             return true;
         }
@@ -563,8 +637,8 @@ namespace Infragistics.Win.UltraWinGrid
             EnsureData();
             var hit = HitTest(p.X, p.Y);
             var col = ColumnAt(hit.ColumnIndex);
-            var row = hit.Type == DataGridViewHitTestType.Cell && hit.RowIndex >= 0 && hit.RowIndex < view.Count ? view[hit.RowIndex] : null;
-            if (type == typeof(UltraGridCell)) return row != null && col != null ? row.Cells[col] : null;
+            var row = hit.Type == DataGridViewHitTestType.Cell && hit.RowIndex >= 0 && hit.RowIndex < display.Count ? display[hit.RowIndex] : null;
+            if (type == typeof(UltraGridCell)) return row != null && !row.IsGroupByRow && col != null ? row.Cells[col] : null;
             if (type == typeof(UltraGridRow)) return row;
             if (type == typeof(UltraGridColumn)) return col;
             return null;

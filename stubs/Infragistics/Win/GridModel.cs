@@ -355,12 +355,12 @@ namespace Infragistics.Win.UltraWinGrid
     {
         readonly UltraGrid grid;
         internal RowsCollection(UltraGrid grid) { this.grid = grid; }
-        public int Count => grid.AllRows.Count;
-        public UltraGridRow this[int index] => grid.AllRows[index];
+        public int Count => grid.TopRows.Count;
+        public UltraGridRow this[int index] => grid.TopRows[index];
         public int FilteredInNonGroupByRowCount => grid.ViewRows.Count;
-        public void ExpandAll(bool recursive) { }
-        public void CollapseAll(bool recursive) { }
-        public RowEnumerator GetEnumerator() => new RowEnumerator(grid.AllRows);
+        public void ExpandAll(bool recursive) => grid.Expand(true, recursive);
+        public void CollapseAll(bool recursive) => grid.Expand(false, recursive);
+        public RowEnumerator GetEnumerator() => new RowEnumerator(grid.TopRows);
         IEnumerator<UltraGridRow> IEnumerable<UltraGridRow>.GetEnumerator() => GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -374,11 +374,19 @@ namespace Infragistics.Win.UltraWinGrid
         internal int ListIndex;
         internal void ClearCache() { foreach (var c in CellMap.Values) c.ClearCache(); }
 
+        // A group-by row: the grouped column and value, its rows (data rows or the next level's group-by rows)
+        // and the number of data rows under it.
+        internal UltraGridColumn GroupColumn;
+        internal object GroupValue;
+        internal List<UltraGridRow> Children;
+        internal int Level, ItemCount;
+        internal bool Expanded = true;
+
         public object ListObject { get; internal set; }
         public int Index { get; internal set; }
         public UltraGridBand Band => grid.Band;
         public CellsCollection Cells { get; }
-        public bool IsGroupByRow => false;
+        public bool IsGroupByRow => GroupColumn != null;
         public bool IsSummaryRow => false;
         public bool IsFilteredOut { get; internal set; }
         public bool Activate() => grid.Activate(this, null);
@@ -557,7 +565,7 @@ namespace Infragistics.Win.UltraWinGrid
         internal bool GroupBy { get; }
     }
 
-    // Sorted and group-by columns; a group-by column is shown as a sort.
+    // Sorted and group-by columns; the rows are grouped by the group-by columns, in their order, before any other sort.
     public class SortedColumnsCollection
     {
         readonly UltraGridBand band;
