@@ -21,7 +21,7 @@ if ! up 10000; then
 fi
 for c in mainapp-updates trial-addons reveal-dashboards; do python3 stubs/azurite/put_blob.py $c >/dev/null; done
 for i in $(seq 50); do up 1433 && up 8731 && break; sleep 0.2; done
-export LANG=en_US.UTF-8 MONO_IOMAP=all PATH="$ROOT/stubs/xdg-open:$PATH" OPENER_LOG="$RUN/opened.log"
+export LANG=en_US.UTF-8 MONO_IOMAP=all PATH="$ROOT/stubs/xdg-open:$PATH" OPENER_LOG="$RUN/opened.log" OUTLOOK_OUTBOX="$RUN/outbox"
 cd "$RUN"
 if [ "$1" = example ]; then EXE=$ROOT/examples/LibraryExample/bin/Debug/net48/LibraryExample.exe
 else EXE=$ROOT/003_ObnoRo/src/bin/Debug/net48/ObnoRo.exe; fi

@@ -1,5 +1,12 @@
 // Stand-in for the Outlook interop assembly (Microsoft.Office.Interop.Outlook); Outlook does not run here.
+// A mail item shows its message plainly and, on Send, stores it with copies of its attachments in an outbox folder:
+// the folder named by the OUTLOOK_OUTBOX environment variable, else "outbox" in the temporary folder.
 using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
 
 namespace Microsoft.Office.Interop.Outlook
 {
@@ -11,7 +18,7 @@ namespace Microsoft.Office.Interop.Outlook
 
     public class Application
     {
-        public object CreateItem(OlItemType itemType) => throw new NotSupportedException("Outlook is not available on this machine");
+        public object CreateItem(OlItemType itemType) => new OutboxMailItem();
     }
 
     public interface Attachments
@@ -31,4 +38,47 @@ namespace Microsoft.Office.Interop.Outlook
     }
 
     public interface MailItem : _MailItem { }
+
+    // The attached files: their paths and the names they are sent under.
+    internal class OutboxAttachments : Attachments
+    {
+        internal readonly List<KeyValuePair<string, string>> Files = new List<KeyValuePair<string, string>>();
+
+        public object Add(object source, object type, object position, object displayName)
+        {
+            var path = Convert.ToString(source);
+            Files.Add(new KeyValuePair<string, string>(path, Convert.ToString(displayName ?? Path.GetFileName(path))));
+            return null;
+        }
+    }
+
+    internal class OutboxMailItem : MailItem
+    {
+        readonly OutboxAttachments attachments = new OutboxAttachments();
+        public string To { get; set; }
+        public string Subject { get; set; }
+        public string HTMLBody { get; set; } = "";
+        public OlImportance Importance { get; set; }
+        public Attachments Attachments => attachments;
+
+        string Text => "To: " + To + "\r\nSubject: " + Subject + "\r\nImportance: " + Importance
+            + "\r\nAttachments: " + string.Join(", ", attachments.Files.Select(f => f.Value)) + "\r\n\r\n" + HTMLBody;
+
+        // Shows the message in a window; a modal display returns when the user closes it.
+        public void Display(object modal)
+        {
+            var form = new Form { Name = "OutlookMailItem", Text = Subject, Size = new Size(600, 400), StartPosition = FormStartPosition.CenterScreen };
+            form.Controls.Add(new TextBox { Multiline = true, ReadOnly = true, Dock = DockStyle.Fill, ScrollBars = ScrollBars.Both, Text = Text });
+            if (Convert.ToBoolean(modal)) using (form) form.ShowDialog(); else form.Show();
+        }
+
+        public void Send()
+        {
+            var outbox = Environment.GetEnvironmentVariable("OUTLOOK_OUTBOX");
+            var folder = Path.Combine(string.IsNullOrEmpty(outbox) ? Path.Combine(Path.GetTempPath(), "outbox") : outbox, DateTime.Now.ToString("yyyyMMdd-HHmmss-fff"));
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "message.txt"), Text);
+            foreach (var f in attachments.Files) File.Copy(f.Key, Path.Combine(folder, f.Value), true);
+        }
+    }
 }

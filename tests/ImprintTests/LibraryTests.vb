@@ -165,6 +165,38 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
+    Public Sub SendGridByEmail_AsksForOutlook_ThenLeavesTheGridInTheOutbox()
+        InfraWinHelper.Format_DGV_and_Summaries_Common(oGrid, False)
+        Dim oOutbox As String = Path.Combine(oFolder, "outbox")
+        Environment.SetEnvironmentVariable("OUTLOOK_OUTBOX", oOutbox)
+        Dim oShown As String = Nothing
+        Using oCatcher As New MsgBoxCatcher(Sub(f)
+                                                If f.Name = "OutlookMailItem" Then
+                                                    oShown = f.Text
+                                                    f.Close()
+                                                End If
+                                            End Sub)
+            ClickMenu("ToolSendGridByEmail")
+            Assert.Equal("BMS365: Please open Outlook and try again.", oCatcher.AllText)
+            oCatcher.Texts.Clear()
+            Dim oOutlook As String = Path.Combine(oFolder, "Outlook")
+            File.Copy("/bin/sleep", oOutlook)
+            Dim oProcess As Process = Process.Start(oOutlook, "60")
+            Try
+                ClickMenu("ToolSendGridByEmail")
+            Finally
+                oProcess.Kill()
+            End Try
+            Assert.Empty(oCatcher.Texts)
+        End Using
+        Assert.Equal("Export from BMS Test Orders (8).xlsx", oShown)
+        Dim oMail As String = Directory.GetDirectories(oOutbox).Single
+        Assert.Contains("Subject: Export from BMS Test Orders (8).xlsx", File.ReadAllText(Path.Combine(oMail, "message.txt")))
+        Dim oRows = MiniExcelLibs.MiniExcel.Query(Path.Combine(oMail, "Test Orders (8).xlsx")).Cast(Of IDictionary(Of String, Object)).ToList
+        Assert.Equal({"PNL-200", "BLT-M8-30"}, {oRows(3)("B"), oRows(2)("B")})
+    End Sub
+
+    <Fact>
     Public Sub GridToDataTable_BothForms()
         oGrid.DisplayLayout.Bands(0).ColumnFilters("SITE_ID").FilterConditions.Add(FilterComparisionOperator.Equals, "EAST")
         Dim oAll As DataTable = InfraWinHelper.GetDatatableFromUltragridDataSource_Common(oGrid)
