@@ -157,7 +157,8 @@ namespace Infragistics.Win.UltraWinEditors
         }
 
         protected override void OnFontChanged(EventArgs e) { base.OnFontChanged(e); Height = Box.Height; }
-        protected override void OnResize(EventArgs e) { base.OnResize(e); Box.Width = ClientSize.Width; }
+        // The box fills the editor, also after the form's auto-scaling has scaled it as a child (its drop-down button stays in sight).
+        protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); Box.Bounds = new Rectangle(0, 0, ClientSize.Width, Box.Height); }
         public void BeginInit() { }
         public void EndInit() { }
     }
