@@ -544,9 +544,11 @@ namespace Infragistics.Win.UltraWinGrid
             var sorted = Band.SortedColumns;
             var s = sorted.Entries.FirstOrDefault(x => x.Column == col);
             bool desc = s != null && !s.Descending;
-            if ((ModifierKeys & Keys.Control) == 0) sorted.Entries.Clear();
-            else if (s != null) sorted.Entries.Remove(s);
-            sorted.Entries.Add(new SortEntry(col, desc, false));
+            // Group-by columns stay; a click on one turns the order of its groups.
+            if ((ModifierKeys & Keys.Control) == 0) sorted.Entries.RemoveAll(x => !x.GroupBy && x != s);
+            int i = sorted.Entries.IndexOf(s);
+            var entry = new SortEntry(col, desc, s != null && s.GroupBy);
+            if (i < 0) sorted.Entries.Add(entry); else sorted.Entries[i] = entry;
             ApplyView();
         }
 
