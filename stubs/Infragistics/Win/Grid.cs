@@ -95,7 +95,7 @@ namespace Infragistics.Win.UltraWinGrid
             {
                 var cells = new List<UltraGridCell>();
                 foreach (DataGridViewCell c in SelectedCells)
-                    if (DataRowAt(c.RowIndex) != null && ColumnAt(c.ColumnIndex) != null) cells.Add(display[c.RowIndex].Cells[ColumnAt(c.ColumnIndex)]);
+                    if (DataRowAt(c.RowIndex) is UltraGridRow row && ColumnAt(c.ColumnIndex) != null) cells.Add(row.Cells[ColumnAt(c.ColumnIndex)]);
                 return new Selected(cells);
             }
         }
@@ -105,7 +105,8 @@ namespace Infragistics.Win.UltraWinGrid
         internal IList<UltraGridRow> ViewRows { get { EnsureData(); return view; } }
         internal IList<UltraGridRow> TopRows { get { EnsureData(); return top; } }
 
-        UltraGridRow DataRowAt(int index) => index >= 0 && index < display.Count && !display[index].IsGroupByRow ? display[index] : null;
+        UltraGridRow RowAt(int index) => index >= 0 && index < display.Count ? display[index] : null;
+        UltraGridRow DataRowAt(int index) => RowAt(index) is UltraGridRow row && !row.IsGroupByRow ? row : null;
 
         void OnListChanged(object sender, ListChangedEventArgs e) => DataChanged();
 
@@ -418,7 +419,8 @@ namespace Infragistics.Win.UltraWinGrid
         {
             base.OnCellValuePushed(e);
             var col = ColumnAt(e.ColumnIndex);
-            if (col != null && DataRowAt(e.RowIndex) != null) display[e.RowIndex].Cells[col].Value = e.Value;
+            var row = DataRowAt(e.RowIndex);
+            if (col != null && row != null) row.Cells[col].Value = e.Value;
         }
 
         protected override void OnCellFormatting(DataGridViewCellFormattingEventArgs e)
@@ -460,8 +462,8 @@ namespace Infragistics.Win.UltraWinGrid
         protected override void OnRowPostPaint(DataGridViewRowPostPaintEventArgs e)
         {
             base.OnRowPostPaint(e);
-            if (e.RowIndex >= display.Count || !display[e.RowIndex].IsGroupByRow) return;
-            var g = display[e.RowIndex];
+            var g = RowAt(e.RowIndex);
+            if (g == null || !g.IsGroupByRow) return;
             var a = DisplayLayout.Override.GroupByRowAppearance;
             int left = e.RowBounds.Left + (RowHeadersVisible ? RowHeadersWidth : 0);
             var r = new Rectangle(left, e.RowBounds.Top, Math.Max(e.RowBounds.Right, ClientSize.Width) - left, e.RowBounds.Height - 1);
@@ -480,7 +482,7 @@ namespace Infragistics.Win.UltraWinGrid
             var cc = CurrentCell;
             if (cc == null) return;
             activeColumn = ColumnAt(cc.ColumnIndex) ?? activeColumn;
-            var row = cc.RowIndex >= 0 && cc.RowIndex < display.Count ? display[cc.RowIndex] : null;
+            var row = RowAt(cc.RowIndex);
             if (row != null && row != activeRow)
             {
                 activeRow = row;
@@ -511,18 +513,19 @@ namespace Infragistics.Win.UltraWinGrid
         {
             base.OnCellDoubleClick(e);
             var col = ColumnAt(e.ColumnIndex);
-            if (col != null && DataRowAt(e.RowIndex) != null)
-                DoubleClickCell?.Invoke(this, new DoubleClickCellEventArgs(display[e.RowIndex].Cells[col]));
+            var row = DataRowAt(e.RowIndex);
+            if (col != null && row != null) DoubleClickCell?.Invoke(this, new DoubleClickCellEventArgs(row.Cells[col]));
         }
 
         protected override void OnCellContentClick(DataGridViewCellEventArgs e)
         {
             base.OnCellContentClick(e);
             var col = ColumnAt(e.ColumnIndex);
-            if (col != null && col.Style == ColumnStyle.Button && DataRowAt(e.RowIndex) != null)
+            var row = DataRowAt(e.RowIndex);
+            if (col != null && col.Style == ColumnStyle.Button && row != null)
             {
-                Activate(display[e.RowIndex], col);
-                ClickCellButton?.Invoke(this, new CellEventArgs(display[e.RowIndex].Cells[col]));
+                Activate(row, col);
+                ClickCellButton?.Invoke(this, new CellEventArgs(row.Cells[col]));
             }
         }
 
@@ -639,7 +642,7 @@ namespace Infragistics.Win.UltraWinGrid
             EnsureData();
             var hit = HitTest(p.X, p.Y);
             var col = ColumnAt(hit.ColumnIndex);
-            var row = hit.Type == DataGridViewHitTestType.Cell && hit.RowIndex >= 0 && hit.RowIndex < display.Count ? display[hit.RowIndex] : null;
+            var row = hit.Type == DataGridViewHitTestType.Cell ? RowAt(hit.RowIndex) : null;
             if (type == typeof(UltraGridCell)) return row != null && !row.IsGroupByRow && col != null ? row.Cells[col] : null;
             if (type == typeof(UltraGridRow)) return row;
             if (type == typeof(UltraGridColumn)) return col;
