@@ -1,10 +1,26 @@
 // Stand-in for the shared types of Infragistics.Win (appearances, font data, plain enums, editor buttons).
 using System;
 using System.Drawing;
+using System.Reflection;
+using System.Runtime.ExceptionServices;
 using System.Windows.Forms;
 
 namespace Infragistics.Win
 {
+    // The controls change their window only on the thread that owns it, as Windows does for the real ones:
+    // work asked for from another thread runs there, and that thread waits for it.
+    internal static class OwnerThread
+    {
+        internal static bool Run(Control control, Action work)
+        {
+            if (!control.InvokeRequired || !control.IsHandleCreated) return false;
+            // Mono wraps what the work throws; the caller gets it as it was thrown, as with .NET's Invoke.
+            try { control.Invoke(work); }
+            catch (TargetInvocationException e) when (e.InnerException != null) { ExceptionDispatchInfo.Capture(e.InnerException).Throw(); }
+            return true;
+        }
+    }
+
     public enum DefaultableBoolean { Default, True, False }
     public enum HAlign { Default, Left, Center, Right }
     public enum VAlign { Default, Top, Middle, Bottom }

@@ -21,7 +21,7 @@ namespace Infragistics.Win.UltraWinEditors
     public class UltraTextEditor : TextBox, ISupportInitialize
     {
         Appearance appearance;
-        public object Value { get => Text; set => Text = value?.ToString() ?? ""; }
+        public object Value { get => Text; set { if (!OwnerThread.Run(this, () => Value = value)) Text = value?.ToString() ?? ""; } }
         public Appearance Appearance { get => appearance; set { appearance = value; Apply(); } }
         void Apply()
         {
@@ -95,6 +95,7 @@ namespace Infragistics.Win.UltraWinEditors
             get => Box.Text;
             set
             {
+                if (OwnerThread.Run(this, () => Text = value)) return;
                 int i = IndexOfText(value);
                 if (i >= 0) Box.SelectedIndex = i;
                 else { Box.SelectedIndex = -1; Box.Text = value ?? ""; }
@@ -106,6 +107,7 @@ namespace Infragistics.Win.UltraWinEditors
             get { int i = IndexOfText(Box.Text); return i < 0 ? null : ((ValueListItem)Box.Items[i]).DataValue; }
             set
             {
+                if (OwnerThread.Run(this, () => Value = value)) return;
                 for (int i = 0; i < Box.Items.Count; i++)
                     if (Equals(((ValueListItem)Box.Items[i]).DataValue, value)) { Box.SelectedIndex = i; return; }
                 Text = value?.ToString();

@@ -135,7 +135,7 @@ namespace Infragistics.Win.UltraWinGrid
         // Reads the bound list again: columns follow its properties, rows keep their identity by list item.
         internal void EnsureData()
         {
-            if (!dataDirty) return;
+            if (OwnerThread.Run(this, EnsureData) || !dataDirty) return;
             dataDirty = false;
             var props = list == null ? new PropertyDescriptorCollection(null) : ListBindingHelper.GetListItemProperties(list);
             var table = (list as DataView ?? (list as BindingSource)?.List as DataView)?.Table;
@@ -161,6 +161,7 @@ namespace Infragistics.Win.UltraWinGrid
         // Sorts, filters and sums the rows, then shows them. A pending edit is ended first, while its row is still at its place.
         internal void ApplyView()
         {
+            if (OwnerThread.Run(this, ApplyView)) return;
             if (IsCurrentCellInEditMode && !EndEdit()) CancelEdit();
             if (dataDirty) { EnsureData(); return; }
             var band = Band;
@@ -222,6 +223,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         internal void Expand(bool expanded, bool recursive)
         {
+            if (OwnerThread.Run(this, () => Expand(expanded, recursive))) return;
             EnsureData();
             SetExpanded(top, expanded, recursive);
             RefreshDisplay();
@@ -290,7 +292,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         internal void LayoutChanged()
         {
-            if (dataDirty) return;
+            if (OwnerThread.Run(this, LayoutChanged) || dataDirty) return;
             quiet++;
             try { SyncColumns(); ShowRows(); } finally { quiet--; }
             Invalidate();
@@ -304,6 +306,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         internal void FormulaChanged()
         {
+            if (OwnerThread.Run(this, FormulaChanged)) return;
             foreach (var r in all) r.ClearCache();
             if (!dataDirty) ApplyView();
         }
@@ -493,6 +496,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         internal bool Activate(UltraGridRow row, UltraGridColumn col)
         {
+            bool done = false;
+            if (OwnerThread.Run(this, () => done = Activate(row, col))) return done;
             EnsureData();
             int ri = display.IndexOf(row);
             var dc = col?.Dgv != null && col.Dgv.DataGridView == this && col.Dgv.Visible ? col.Dgv : FirstVisibleColumn();
@@ -587,6 +592,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         public bool PerformAction(UltraGridAction action, bool shift, bool control)
         {
+            bool done = false;
+            if (OwnerThread.Run(this, () => done = PerformAction(action, shift, control))) return done;
             EnsureData();
             switch (action)
             {

@@ -68,6 +68,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         public void LoadFromXml(string path)
         {
+            if (OwnerThread.Run(grid, () => LoadFromXml(path))) return;
             grid.EnsureData();
             var root = XElement.Load(path);
             int i = 0;
@@ -183,6 +184,8 @@ namespace Infragistics.Win.UltraWinGrid
             Summaries = new SummarySettingsCollection(this);
         }
         internal UltraGrid Grid;
+        // Columns, sorts, filters and summaries change on the thread that owns the grid's window.
+        internal bool OnOwner(Action work) => Grid != null && OwnerThread.Run(Grid, work);
         public string Key { get; }
         public int Index => 0;
         public ColumnsCollection Columns { get; }
@@ -212,6 +215,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         public UltraGridColumn Add(string key)
         {
+            UltraGridColumn added = null;
+            if (band.OnOwner(() => added = Add(key))) return added;
             Ensure();
             var c = new UltraGridColumn(key, 0);
             AddInternal(c);
@@ -221,6 +226,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         public void Remove(UltraGridColumn column)
         {
+            if (band.OnOwner(() => Remove(column))) return;
             Ensure();
             Items.Remove(column);
             order.Remove(column);
@@ -295,7 +301,7 @@ namespace Infragistics.Win.UltraWinGrid
             set
             {
                 if (column.Band == null) column.PendingPosition = value;
-                else { column.Band.Columns.Move(column, value); column.Changed(); }
+                else if (!column.Band.OnOwner(() => VisiblePosition = value)) { column.Band.Columns.Move(column, value); column.Changed(); }
             }
         }
     }
@@ -481,6 +487,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         internal ColumnFilter Get(string key)
         {
+            ColumnFilter found = null;
+            if (band.OnOwner(() => found = Get(key))) return found;
             var f = Filters.FirstOrDefault(x => string.Equals(x.Key, key, StringComparison.OrdinalIgnoreCase));
             if (f == null) Filters.Add(f = new ColumnFilter(band, key));
             return f;
@@ -491,6 +499,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         public void ClearAllFilters()
         {
+            if (band.OnOwner(ClearAllFilters)) return;
             bool any = Filters.Any(f => f.FilterConditions.Count > 0);
             Filters.Clear();
             if (any) band.Grid?.FiltersChanged(null, null);
@@ -505,6 +514,7 @@ namespace Infragistics.Win.UltraWinGrid
     {
         readonly UltraGridBand band;
         internal ColumnFilter(UltraGridBand band, string key) { this.band = band; Key = key; FilterConditions = new FilterConditionsCollection(this); }
+        internal UltraGridBand Band => band;
         internal string Key { get; }
         public UltraGridColumn Column => band.Columns.Find(Key);
         public FilterLogicalOperator LogicalOperator { get; set; }
@@ -512,7 +522,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         public void ClearFilterConditions()
         {
-            if (FilterConditions.Count == 0) return;
+            if (band.OnOwner(ClearFilterConditions) || FilterConditions.Count == 0) return;
             FilterConditions.Items.Clear();
             Changed();
         }
@@ -539,6 +549,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         public FilterCondition Add(FilterComparisionOperator op, object compareValue)
         {
+            FilterCondition added = null;
+            if (filter.Band.OnOwner(() => added = Add(op, compareValue))) return added;
             var c = new FilterCondition(op, compareValue);
             Items.Add(c);
             filter.Changed();
@@ -575,6 +587,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         public UltraGridColumn Add(string key, bool descending, bool groupBy)
         {
+            UltraGridColumn added = null;
+            if (band.OnOwner(() => added = Add(key, descending, groupBy))) return added;
             var c = band.Columns[key];
             Entries.RemoveAll(s => s.Column == c);
             Entries.Add(new SortEntry(c, descending, groupBy));
@@ -584,7 +598,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         public void Clear()
         {
-            if (Entries.Count == 0) return;
+            if (band.OnOwner(Clear) || Entries.Count == 0) return;
             Entries.Clear();
             band.Grid?.ApplyView();
         }
@@ -600,6 +614,8 @@ namespace Infragistics.Win.UltraWinGrid
 
         public SummarySettings Add(string key, SummaryType type, UltraGridColumn sourceColumn)
         {
+            SummarySettings added = null;
+            if (band.OnOwner(() => added = Add(key, type, sourceColumn))) return added;
             if (Items.Any(s => string.Equals(s.Key, key, StringComparison.OrdinalIgnoreCase))) throw new ArgumentException("A summary with this key already exists: " + key);
             var s = new SummarySettings(band, key, type, sourceColumn);
             Items.Add(s);
@@ -609,7 +625,7 @@ namespace Infragistics.Win.UltraWinGrid
 
         public void Clear()
         {
-            if (Items.Count == 0) return;
+            if (band.OnOwner(Clear) || Items.Count == 0) return;
             Items.Clear();
             band.Grid?.ApplyView();
         }
