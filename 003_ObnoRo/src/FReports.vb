@@ -51,8 +51,8 @@ Public Class FReports
         ' first filled.
         oAllControlsLoaded = True
         Call Starting()
-        ' This must be set before StartSocketServer, because socket requests change controls from
-        ' a pool thread.
+        ' This is set before StartSocketServer. Socket requests are read on a pool thread and
+        ' handed to this form's thread with Invoke.
         Control.CheckForIllegalCrossThreadCalls = False
         Call StartSocketServer()
     End Sub
@@ -352,7 +352,7 @@ Public Class FReports
             Dim oData As String = ""
             ' The barcode column is optional; without it no image is added.
             If DGV_IMPRINT_DOCS.DisplayLayout.Bands(0).Columns.Exists("DATA_FOR_GENERATING_BARCODE_IMAGE") Then
-                oData = DGV_IMPRINT_DOCS.ActiveRow.Cells("DATA_FOR_GENERATING_BARCODE_IMAGE").Value
+                oData = DGV_IMPRINT_DOCS.ActiveRow.Cells("DATA_FOR_GENERATING_BARCODE_IMAGE").Value.ToString
             End If
 
             ' The connection is never opened here. SqlDataAdapter.Fill opens a closed connection
@@ -385,6 +385,7 @@ Public Class FReports
                 Dim image1 As Image = SfBarcode1.ToImage()
                 Dim io As MemoryStream = New System.IO.MemoryStream()
                 image1.Save(io, System.Drawing.Imaging.ImageFormat.Png)
+                image1.Dispose()
 
                 ' Add a column to the table
                 If ds.Tables(0).Columns.Contains("BARCODE_IMAGE") Then
@@ -579,13 +580,17 @@ Public Class FReports
             ' another accept.
             IsSocketServerTryingToStart = True
             Try
-                For Each Client In SocketClients
-                    Client.Close()
-                Next
+                SyncLock SocketClients
+                    For Each Client In SocketClients
+                        Client.Close()
+                    Next
+                End SyncLock
                 Server.Stop()
                 IsSocketServerRunning = False
             Catch ex As Exception
-                StopSocketServer()
+                ' A client that fails to close does not keep the listener running.
+                Server.Stop()
+                IsSocketServerRunning = False
             End Try
             IsSocketServerTryingToStart = False
         End If
@@ -599,7 +604,9 @@ Public Class FReports
                 ' connect while this one is still sending. It is not queued while a stop is in
                 ' progress.
                 If Not IsSocketServerTryingToStart Then ThreadPool.QueueUserWorkItem(AddressOf HandleSocketClient)
-                SocketClients.Add(Client)
+                SyncLock SocketClients
+                    SocketClients.Add(Client)
+                End SyncLock
                 oClient = Client
 
                 ' The writer and reader are not disposed, because disposing either one would also
@@ -615,35 +622,45 @@ Public Class FReports
 
                             'Parse strg.
                             Dim oParsedCommandLineArgs As List(Of ParsedCommandLine) = ParseCommandLineArgumentsMessageFromSocket(strg)
-                            ' This runs on a thread-pool thread. Binding and control updates here
-                            ' rely on cross-thread checks being turned off in FLabels_Shown.
-                            ParsedCommandLineBindingSource.DataSource = oParsedCommandLineArgs
-
-                            Call RefreshReportFromCommandLine(oParsedCommandLineArgs)
-                            ' Exit Sub leaves the Using block, which disposes the client. The
-                            ' SocketClients removal below the block is not reached on this path.
+                            ' This runs on a thread-pool thread. The binding and the controls are
+                            ' changed on the form's thread, which Invoke waits for.
+                            Me.Invoke(Sub()
+                                          ParsedCommandLineBindingSource.DataSource = oParsedCommandLineArgs
+                                          Call RefreshReportFromCommandLine(oParsedCommandLineArgs)
+                                      End Sub)
+                            ' Exit Sub leaves the Using block, which disposes the client. It skips
+                            ' the SocketClients removal below the block, so the client is removed here.
+                            SyncLock SocketClients
+                                SocketClients.Remove(Client)
+                            End SyncLock
                             Exit Sub
 
                         End If
                     End If
                 Catch ex As Exception
                     ' The client disconnect
-                    If SocketClients.Contains(Client) Then
-                        SocketClients.Remove(Client)
-                        Client.Close()
-                    End If
+                    SyncLock SocketClients
+                        If SocketClients.Contains(Client) Then
+                            SocketClients.Remove(Client)
+                            Client.Close()
+                        End If
+                    End SyncLock
                 End Try
             End Using
-            If SocketClients.Contains(oClient) Then
-                SocketClients.Remove(oClient)
-                oClient.Close()
-            End If
+            SyncLock SocketClients
+                If SocketClients.Contains(oClient) Then
+                    SocketClients.Remove(oClient)
+                    oClient.Close()
+                End If
+            End SyncLock
         Catch ex As Exception
             ' The client disconnected here
-            If SocketClients.Contains(oClient) Then
-                SocketClients.Remove(oClient)
-                oClient.Close()
-            End If
+            SyncLock SocketClients
+                If SocketClients.Contains(oClient) Then
+                    SocketClients.Remove(oClient)
+                    oClient.Close()
+                End If
+            End SyncLock
         End Try
     End Sub
 
@@ -673,18 +690,20 @@ Public Class FReports
     Public Function SendToSocketClients(Data As String) As Object
         If IsSocketServerRunning AndAlso SocketClients.Count > 0 Then
             Try
-                For Each Client As TcpClient In SocketClients
-                    ' The writer is left undisposed so that the client's stream stays open for
-                    ' later sends.
-                    Dim Sw As New StreamWriter(Client.GetStream())
-                    Sw.WriteLine(Data)
-                    Sw.Flush()
-                Next
+                SyncLock SocketClients
+                    For Each Client As TcpClient In SocketClients
+                        ' The writer is left undisposed so that the client's stream stays open for
+                        ' later sends.
+                        Dim Sw As New StreamWriter(Client.GetStream())
+                        Sw.WriteLine(Data)
+                        Sw.Flush()
+                    Next
+                End SyncLock
             Catch ex As Exception
-                SendToSocketClients(Data)
+                Return False
             End Try
         End If
-        ' The result is always True, whether or not anything was sent.
+        ' The result is True unless a send failed, also when there was no client to send to.
         Return True
     End Function
 End Class

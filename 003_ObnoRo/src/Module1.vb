@@ -114,7 +114,9 @@ Module Module1
             End If
             MsgBox(msg, MsgBoxStyle.Information, "TELVENEX")
             TorsatraSharedData.LOG_TO_FILE(msg)
-            oChiv.TE(msg)
+            If Not IsNothing(oChiv) Then  ' oChiv might not have been instantiated yet
+                oChiv.TE(msg)
+            End If
         End Try
 
     End Sub

@@ -39,24 +39,28 @@ Public Class FDownloadUpdateAzure
                         System.IO.File.Delete(oZipFileCompletePath)
                     End If
                     BGW_Download.ReportProgress(0, "Downloading upgrade to " & vbNewLine & oParentAppMainFolder & vbNewLine & "Please wait...")
-                    Dim downloadResponse As BlobDownloadInfo = BlobContainerClient.GetBlobClient(ZipBlob.Name).Download().Value
-                    Dim ms As System.IO.MemoryStream = New IO.MemoryStream()
+                    Using downloadResponse As BlobDownloadInfo = BlobContainerClient.GetBlobClient(ZipBlob.Name).Download().Value
+                        Dim ms As System.IO.MemoryStream = New IO.MemoryStream()
 
-                    Dim bytes() As Byte = New Byte(8192) {}
-                    Dim bytesSoFar As Long = downloadResponse.ContentLength
-                    Dim totalReadSoFar As Integer = 0
-                    Dim readLastTime As Integer = 1
-                    Dim percent As Integer
-                    Dim fileStream As New System.IO.FileStream(oZipFileCompletePath, IO.FileMode.OpenOrCreate)
-                    While readLastTime > 0
-                        readLastTime = downloadResponse.Content.Read(bytes, 0, bytes.Length)
-                        fileStream.Write(bytes, 0, readLastTime)
-                        ms.Write(bytes, 0, readLastTime)
-                        totalReadSoFar += readLastTime
-                        percent = (totalReadSoFar / bytesSoFar) * 100
-                        BGW_Download.ReportProgress(percent, "Total to Download: " & (bytesSoFar / 1024 / 1024).ToString("N1") & " Mb" & vbNewLine & "Remaining: " & ((bytesSoFar - totalReadSoFar) / 1024 / 1024).ToString("N1") & " Mb")
-                    End While
-                    fileStream.Close()
+                        Dim bytes() As Byte = New Byte(8192) {}
+                        Dim bytesSoFar As Long = downloadResponse.ContentLength
+                        Dim totalReadSoFar As Integer = 0
+                        Dim readLastTime As Integer = 1
+                        Dim percent As Integer
+                        Using fileStream As New System.IO.FileStream(oZipFileCompletePath, IO.FileMode.OpenOrCreate)
+                            While readLastTime > 0
+                                readLastTime = downloadResponse.Content.Read(bytes, 0, bytes.Length)
+                                fileStream.Write(bytes, 0, readLastTime)
+                                ms.Write(bytes, 0, readLastTime)
+                                totalReadSoFar += readLastTime
+                                percent = (totalReadSoFar / bytesSoFar) * 100
+                                BGW_Download.ReportProgress(percent, "Total to Download: " & (bytesSoFar / 1024 / 1024).ToString("N1") & " Mb" & vbNewLine & "Remaining: " & ((bytesSoFar - totalReadSoFar) / 1024 / 1024).ToString("N1") & " Mb")
+                            End While
+                        End Using
+                    End Using
+                Else
+                    ' Without the archive nothing is unzipped, so the installed version stays as it is.
+                    Throw New FileNotFoundException("The upgrade file " & BlobToDownloadName & " was not found.")
                 End If
                 Thread.Sleep(1500)
                 BGW_Download.ReportProgress(0, "Unzipping upgrade file to: " & vbNewLine & oParentAppMainFolder)
@@ -64,19 +68,22 @@ Public Class FDownloadUpdateAzure
                 BGW_Download.ReportProgress(0, "Almost ready...")
                 Thread.Sleep(2000)
                 UnzipFile()
+                If Not UnzippedFileOk Then Exit Sub
 
             End If
             If NewAddOnsAvailable Then
                 BGW_Download.ReportProgress(0, "Upgrading Add-Ons...")
-                DownloadAddOnsOrRevealDashboardsUpdates(oAzureContainerTrialAddOnsUpdateUrl, oTrialAddOnsFolder)
+                If Not DownloadAddOnsOrRevealDashboardsUpdates(oAzureContainerTrialAddOnsUpdateUrl, oTrialAddOnsFolder) Then Exit Sub
                 If String.IsNullOrWhiteSpace(oAzureContainerCustomAddOnsUpdateUrl) = False Then
-                    DownloadAddOnsOrRevealDashboardsUpdates(oAzureContainerCustomAddOnsUpdateUrl, oCustomAddOnsFolder)
+                    If Not DownloadAddOnsOrRevealDashboardsUpdates(oAzureContainerCustomAddOnsUpdateUrl, oCustomAddOnsFolder) Then Exit Sub
                 End If
             End If
             If NewDashboardsAvailable Then
                 BGW_Download.ReportProgress(0, "Upgrading Dashboards...")
-                DownloadAddOnsOrRevealDashboardsUpdates(oAzureContainerRevealStdDashboardsUpdateUrl, oRevealDashboardsTemplatesFolder)
+                If Not DownloadAddOnsOrRevealDashboardsUpdates(oAzureContainerRevealStdDashboardsUpdateUrl, oRevealDashboardsTemplatesFolder) Then Exit Sub
             End If
+            ' Only a download that got here is reported as ready (an error or an early exit leaves the result empty).
+            e.Result = True
         Catch ex As Exception
             MsgBox("Error while downloading upgrade" & vbNewLine & "Please exit the application and try again." & vbNewLine & ex.Message, vbCritical, "BMS365")
         End Try
@@ -125,7 +132,7 @@ Public Class FDownloadUpdateAzure
             MsgBox("Error while downloading upgrade" & vbNewLine & "Please exit the application and try again." & vbNewLine & ex.Message, vbCritical, "BMS365")
         End Try
     End Sub
-    Public Sub DownloadAddOnsOrRevealDashboardsUpdates(AzureContainerUrlByVal As String, DestinationFolder As String)
+    Public Function DownloadAddOnsOrRevealDashboardsUpdates(AzureContainerUrlByVal As String, DestinationFolder As String) As Boolean
         Try
             Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(AzureContainerUrlByVal))
             Dim ZipBlobs As System.Collections.Generic.IEnumerable(Of BlobItem) = BlobContainerClient.GetBlobs.Where(Function(x) x.Name.StartsWith("BMSAddOn") Or
@@ -152,11 +159,12 @@ Public Class FDownloadUpdateAzure
 
 
             Next
-
+            Return True
         Catch ex As Exception
             MsgBox("Error while downloading Add-ons/Dashboards updates. " & vbNewLine & ex.Message, vbCritical, "BMS365")
+            Return False
         End Try
-    End Sub
+    End Function
     Private Sub BGW_Download_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BGW_Download.RunWorkerCompleted
         Try
             If e.Cancelled Then
@@ -168,6 +176,7 @@ Public Class FDownloadUpdateAzure
             End If
             Me.Opacity = 0
             Me.Close()
+            If e.Cancelled OrElse Not CBool(e.Result) Then Exit Sub
             MsgBox("The upgrade file(s) has been downloaded and the version is now ready." & vbNewLine & "Please re-launch the app.", vbInformation, "BMS365")
             oCALLING_FORM.Close()
         Catch ex As Exception
@@ -243,14 +252,12 @@ Public Class FDownloadUpdateAzure
                 Dim blockBytes(CType(currentBlockSize, Integer)) As Byte
                 Using memoryStream As New IO.MemoryStream
                     ' get the next block
-                    blobClient.OpenRead(position, currentBlockSize)
+                    blobClient.DownloadStreaming(New BlobDownloadOptions With {.Range = New Azure.HttpRange(position, currentBlockSize)}).Value.Content.CopyTo(memoryStream)
                     memoryStream.Position = 0
-                    memoryStream.Read(blockBytes, 0, blockBytes.Length)
-                    ' write to file
-                    Using fs As New System.IO.FileStream(oZipFileCompletePath, System.IO.FileMode.OpenOrCreate)
-                        fs.Position = position
-                        fs.Write(blockBytes, 0, blockBytes.Length)
-                    End Using
+                    memoryStream.Read(blockBytes, 0, currentBlockSize)
+                    ' write to the file opened above
+                    fileStream.Position = position
+                    fileStream.Write(blockBytes, 0, currentBlockSize)
 
                     position += currentBlockSize
                     length -= currentBlockSize
@@ -271,9 +278,9 @@ Public Class FDownloadUpdateAzure
             Dim AzureContainer As BlobContainerClient = New BlobContainerClient(New Uri(oAzureContainerMainAppUpdateUrl))
             Dim ZipBlob As BlobClient = AzureContainer.GetBlobClient(imgName)
 
-            Dim fileStream As System.IO.FileStream = File.OpenWrite(My.Application.Info.DirectoryPath & "\" & imgName)
-            Await ZipBlob.DownloadToAsync(fileStream, cancelToken)
-            fileStream.Close()
+            Using fileStream As System.IO.FileStream = File.OpenWrite(My.Application.Info.DirectoryPath & "\" & imgName)
+                Await ZipBlob.DownloadToAsync(fileStream, cancelToken)
+            End Using
         Catch ex As OperationCanceledException
             Throw New OperationCanceledException("DownloadAsync canceled")
         End Try

@@ -91,6 +91,10 @@ Public Class FSmartViewsCommon
 
         Try
 
+            If String.IsNullOrWhiteSpace(StringOperations.RemoveSpecialCharacters(TB_NAME.Text)) Then
+                MsgBox("Please enter a name for the Smart View.", MsgBoxStyle.Exclamation, "BMS365")
+                Exit Sub
+            End If
             ' The results grid is shared by audits, so its layouts go under Audits\<grid caption
             ' before "(">. For example, the caption "Stock Audit (42)" gives the folder name from
             ' "Stock Audit".

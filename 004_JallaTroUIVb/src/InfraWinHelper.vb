@@ -210,7 +210,7 @@ Public Class InfraWinHelper
                         ' Styling uses substring tests for most of these keys. DGV_DoubleClickCell
                         ' matches most keys exactly, so only those exact keys open a record on
                         ' double-click.
-                        Case (oColumName.Key.ToUpper.Contains("PURC_ORDER_ID") Or oColumName.Key.ToUpper.Contains("PO_ID") Or oColumName.Key.ToUpper.Contains("POID") Or oColumName.Key.ToUpper.Contains("PO ID") Or oColumName.Key.ToUpper.Contains("CUST_ORDER_ID") Or oColumName.Key.ToUpper.Contains("CO_ID") Or oColumName.Key.ToUpper.Contains("CUSTORDERS") Or oColumName.Key.ToUpper.Contains("Cust_Order") Or oColumName.Key.ToUpper.Contains("BASE_ID") Or oColumName.Key.ToUpper.Contains("RECEIVER_ID") Or oColumName.Key.ToUpper = "PART_ID" Or oColumName.Key.ToUpper = "PARTID" Or oColumName.Key.ToUpper = "PART" Or oColumName.Key.ToUpper = "PART ID" Or oColumName.Key.ToUpper.Contains("ACCOUNT_ID") Or oColumName.Key.ToUpper.Contains("INVOICE_ID") Or oColumName.Key.ToUpper.Contains("QUOTE_ID") Or oColumName.Key.ToUpper.Contains("PACKLIST_ID") Or oColumName.Key.ToUpper.Contains("PACKLISTS") Or oColumName.Key.ToUpper.Contains("VOUCHER_ID"))
+                        Case (oColumName.Key.ToUpper.Contains("PURC_ORDER_ID") Or oColumName.Key.ToUpper.Contains("PO_ID") Or oColumName.Key.ToUpper.Contains("POID") Or oColumName.Key.ToUpper.Contains("PO ID") Or oColumName.Key.ToUpper.Contains("CUST_ORDER_ID") Or oColumName.Key.ToUpper.Contains("CO_ID") Or oColumName.Key.ToUpper.Contains("CUSTORDERS") Or oColumName.Key.ToUpper.Contains("CUST_ORDER") Or oColumName.Key.ToUpper.Contains("BASE_ID") Or oColumName.Key.ToUpper.Contains("RECEIVER_ID") Or oColumName.Key.ToUpper = "PART_ID" Or oColumName.Key.ToUpper = "PARTID" Or oColumName.Key.ToUpper = "PART" Or oColumName.Key.ToUpper = "PART ID" Or oColumName.Key.ToUpper.Contains("ACCOUNT_ID") Or oColumName.Key.ToUpper.Contains("INVOICE_ID") Or oColumName.Key.ToUpper.Contains("QUOTE_ID") Or oColumName.Key.ToUpper.Contains("PACKLIST_ID") Or oColumName.Key.ToUpper.Contains("PACKLISTS") Or oColumName.Key.ToUpper.Contains("VOUCHER_ID"))
                             ' One Appearance object is shared by every matching column, so
                             ' changing it through one column changes them all.
                             oColumName.CellAppearance = STYLEBLUEUnderlineCursor
@@ -245,12 +245,12 @@ Public Class InfraWinHelper
             End While
             ' These run after the column loop. Formula columns added here are not touched by the
             ' key-name rules above, but they do get friendly captions. Any exception in this
-            ' method ends the remaining steps without a message.
+            ' method ends the remaining steps with a message.
             AddCalculatedFieldsToControlCommon(oDGV)
             AddFriendlyColumnNames(oDGV)
             AddContextMenuToGrid(oDGV)
         Catch ex As Exception
-
+            MsgBox("Error while formatting grid " & vbCrLf & ex.Message, MsgBoxStyle.Critical, "BMS365")
         End Try
     End Sub
     ''' <summary>
@@ -332,7 +332,7 @@ Public Class InfraWinHelper
                             oColumName.Format = "C2"
                         Case oColumName.Key.ToUpper.Contains("QTY")
                             oColumName.Format = "N2"
-                        Case (oColumName.Key.ToUpper.Contains("PURC_ORDER_ID") Or oColumName.Key.ToUpper.Contains("PO_ID") Or oColumName.Key.ToUpper.Contains("POID") Or oColumName.Key.ToUpper.Contains("PO ID") Or oColumName.Key.ToUpper.Contains("CUST_ORDER_ID") Or oColumName.Key.ToUpper.Contains("CO_ID") Or oColumName.Key.ToUpper.Contains("CUSTORDERS") Or oColumName.Key.ToUpper.Contains("Cust_Order") Or oColumName.Key.ToUpper.Contains("BASE_ID") Or oColumName.Key.ToUpper.Contains("RECEIVER_ID") Or oColumName.Key.ToUpper = "PART_ID" Or oColumName.Key.ToUpper = "PARTID" Or oColumName.Key.ToUpper = "PART" Or oColumName.Key.ToUpper = "PART ID" Or oColumName.Key.ToUpper.Contains("ACCOUNT_ID") Or oColumName.Key.ToUpper.Contains("INVOICE_ID") Or oColumName.Key.ToUpper.Contains("PACKLIST_ID") Or oColumName.Key.ToUpper.Contains("PACKLISTS"))
+                        Case (oColumName.Key.ToUpper.Contains("PURC_ORDER_ID") Or oColumName.Key.ToUpper.Contains("PO_ID") Or oColumName.Key.ToUpper.Contains("POID") Or oColumName.Key.ToUpper.Contains("PO ID") Or oColumName.Key.ToUpper.Contains("CUST_ORDER_ID") Or oColumName.Key.ToUpper.Contains("CO_ID") Or oColumName.Key.ToUpper.Contains("CUSTORDERS") Or oColumName.Key.ToUpper.Contains("CUST_ORDER") Or oColumName.Key.ToUpper.Contains("BASE_ID") Or oColumName.Key.ToUpper.Contains("RECEIVER_ID") Or oColumName.Key.ToUpper = "PART_ID" Or oColumName.Key.ToUpper = "PARTID" Or oColumName.Key.ToUpper = "PART" Or oColumName.Key.ToUpper = "PART ID" Or oColumName.Key.ToUpper.Contains("ACCOUNT_ID") Or oColumName.Key.ToUpper.Contains("INVOICE_ID") Or oColumName.Key.ToUpper.Contains("PACKLIST_ID") Or oColumName.Key.ToUpper.Contains("PACKLISTS"))
                             oColumName.CellAppearance = STYLEBLUEUnderlineCursor
 
                     End Select
@@ -340,6 +340,7 @@ Public Class InfraWinHelper
             End While
 
         Catch ex As Exception
+            MsgBox("Error while formatting grid " & vbCrLf & ex.Message, MsgBoxStyle.Critical, "BMS365")
         End Try
     End Sub
     Public Shared Sub AddFriendlyColumnNames(oDGV As UltraGrid)
@@ -842,7 +843,8 @@ Public Class InfraWinHelper
             End If
 
             'Remove Unnecessary Key 
-            For Each aColumn As UltraGridColumn In ControlAsUltraGrid.DisplayLayout.Bands(0).Columns
+            ' A copy of the columns is walked, because columns are removed from the band inside the loop.
+            For Each aColumn As UltraGridColumn In ControlAsUltraGrid.DisplayLayout.Bands(0).Columns.Cast(Of UltraGridColumn).ToList
                 'Remove Columns with empty formula from grid (because a field was just added to the grid from the field list and then the formula dialog was cancelled...so a calculated field has no formula at DS)
                 If Not String.IsNullOrWhiteSpace(aColumn.Formula) Then  'formula is here
                     ' Quotes in the key are doubled for the Select filter, so a key of O'Brien
@@ -969,8 +971,8 @@ Public Class InfraWinHelper
 
                 ' Every "@word" token in the rule's SQL counts as a parameter, including tokens
                 ' inside string literals or comments. Each one must name a column of oInput, whose
-                ' row values are bound to it below.
-                Dim ParametersList As List(Of String) = (From m As Match In System.Text.RegularExpressions.Regex.Matches(oEQ.Query, "\@\w+") Select m.Value).ToList
+                ' row values are bound to it below. A parameter used twice is bound once.
+                Dim ParametersList As List(Of String) = (From m As Match In System.Text.RegularExpressions.Regex.Matches(oEQ.Query, "\@\w+") Select m.Value).Distinct(StringComparer.OrdinalIgnoreCase).ToList
                 Using conn As New SqlConnection(Cstring)
                     Dim comm = New SqlCommand(oEQ.Query, conn)
                     For Each aParameter As String In ParametersList
@@ -1055,7 +1057,6 @@ Public Class InfraWinHelper
                             oBGW.ReportProgress((ProgressNo / TotalRecords) * 100, "Running Logic Extender." & vbCrLf & "Rule: " & oEQ.QueryDescripton & vbCrLf &
                                                 "Record " & ProgressNo & " of " & TotalRecords)
                         End If
-                        ProgressNo = ProgressNo + 1
                         If Not IsNothing(oBGW) Then
                             If oBGW.CancellationPending Then
                                 Exit Sub
@@ -1067,6 +1068,7 @@ Public Class InfraWinHelper
                                                 "Record " & ProgressNo & " of " & TotalRecords
                             oProgress.Report(MyProgressMsgWithPercentage)
                         End If
+                        ProgressNo = ProgressNo + 1
                     Next
                     comm = Nothing
                 End Using
@@ -1118,6 +1120,9 @@ Public Class InfraWinHelper
                        MsgBoxStyle.Critical, "BMS365")
                 ' Blocks the calling thread for 8 seconds after the message box closes.
                 Threading.Thread.Sleep(8000)
+            Else
+                ' With a BGW the error goes to its caller (the worker's e.Error), not a message box.
+                Throw
             End If
         End Try
     End Sub

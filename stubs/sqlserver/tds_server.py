@@ -418,6 +418,11 @@ class Session(socketserver.BaseRequestHandler):
                 values.append((name, value))
         except (ValueError, struct.error, IndexError) as e:
             return error(8016, str(e)) + done(2, tok=0xFE)
+        names = [name.lower() for name, _ in values[2:]]
+        for i, name in enumerate(names):
+            if name in names[:i]:  # as SQL Server: each parameter is declared once
+                return error(134, "The variable name '%s' has already been declared. Variable names must be unique "
+                                  "within a query batch or stored procedure." % name) + done(2, tok=0xFE)
         params = Params((name.lstrip('@').lower(), v) for name, v in values[2:])
         return self.run(values[0][1] if values else '', params, True)
 

@@ -291,6 +291,8 @@ Public Class ImprintJobs
     <Fact> Public Sub Job13_SocketCommandSwitchesTemplateFillsFilterAndLists()
         WithReports(True, Sub(f, c)
                               SelectTemplate(f, "Part_Identification_Label")
+                              Dim oThread As Integer
+                              AddHandler f.ParsedCommandLineBindingSource.DataSourceChanged, Sub() oThread = Threading.Thread.CurrentThread.ManagedThreadId
                               Using t As New TcpClient("localhost", 23370), w As New StreamWriter(t.GetStream())
                                   w.WriteLine("~report=" & Rdl("Location_Identification_Label") & "~id=SHIP")
                                   w.Flush()
@@ -299,6 +301,9 @@ Public Class ImprintJobs
                                   Assert.True(MsgBoxCatcher.WaitFor(Function() oEnd.IsCompleted, 20000))
                               End Using
                               Assert.Equal(1, RowCount(f))
+                              ' Handled on the window's thread; the handled client leaves the server's list.
+                              Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, oThread)
+                              Assert.Empty(CType(GetType(FReports).GetField("SocketClients", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), List(Of TcpClient)))
                               f.CheckShowCommandLineDetails.Checked = True
                               Assert.True(f.DGV_CMD_LINE_ARGS.Visible)
                               Assert.Equal(2, f.DGV_CMD_LINE_ARGS.Rows.Count)
@@ -389,16 +394,19 @@ Public Class ImprintRules
         Assert.Equal({"C:\Rdl\A_Label.rdl", "BRK-100", "2"}, l.Select(Function(p) p.Value).ToArray())
     End Sub
 
-    <Fact> Public Sub TheBarcodeColumnIsOptional()
+    <Fact> Public Sub TheBarcodeColumnIsOptionalAndMayBeNull()
         WithReports(True, Sub(f, c)
-                              File.WriteAllText(Rdl("Plain_Label"), File.ReadAllText(Rdl("Part_Identification_Label")).Replace(" P.ID AS DATA_FOR_GENERATING_BARCODE_IMAGE,", ""))
-                              f.ComboReportNames.Items.Add(Rdl("Plain_Label"), "Plain label")
-                              SelectTemplate(f, "Plain_Label")
-                              f.BtnSearch.PerformClick()
-                              Grid(f).Rows(0).Activate()
-                              Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
-                              Assert.False(dt.Columns.Contains("BARCODE_IMAGE"))
-                              Assert.Empty(c.Texts)
+                              For Each oColumn In {"", " NULL AS DATA_FOR_GENERATING_BARCODE_IMAGE,"}
+                                  Dim oName = "Plain_Label" & oColumn.Length
+                                  File.WriteAllText(Rdl(oName), File.ReadAllText(Rdl("Part_Identification_Label")).Replace(" P.ID AS DATA_FOR_GENERATING_BARCODE_IMAGE,", oColumn))
+                                  f.ComboReportNames.Items.Add(Rdl(oName), oName)
+                                  SelectTemplate(f, oName)
+                                  f.BtnSearch.PerformClick()
+                                  Grid(f).Rows(0).Activate()
+                                  Dim dt = CType(Viewer(f).LocalReport.DataSources(0).Value, DataTable)
+                                  Assert.False(dt.Columns.Contains("BARCODE_IMAGE"))
+                                  Assert.Empty(c.Texts)
+                              Next
                           End Sub)
     End Sub
 End Class

@@ -363,14 +363,17 @@ Public Class LibraryTests
     End Sub
 
     <Fact>
-    Public Sub LogicExtender_MissingParameterColumnStopsIt()
+    Public Sub LogicExtender_MissingParameterColumnStopsIt_AndAWorkerGetsItsErrors()
         Dim oTable As DataTable = oGrid.DataSource
         Dim oRule As New ExtendedQuery With {.Query = "SELECT DESCRIPTION FROM PART WHERE ID = @PART_NO", .QueryDescripton = "Part text", .IsActive = True}
+        Dim oNoServer As String = "Data Source=127.0.0.1,1;Initial Catalog=NONE;User ID=x;Password=y"
         Using oCatcher As New MsgBoxCatcher
-            InfraWinHelper.AddInfoWithLogicExtenderCommon({oRule}, oTable, oGrid, "Data Source=127.0.0.1,1;Initial Catalog=NONE;User ID=x;Password=y", Nothing)
+            InfraWinHelper.AddInfoWithLogicExtenderCommon({oRule}, oTable, oGrid, oNoServer, Nothing)
             Assert.Contains("The parameter PART_NO defined in rule Part text does not exit.", oCatcher.AllText)
         End Using
         Assert.Equal(7, oTable.Columns.Count)
+        oRule.Query = "SELECT DESCRIPTION FROM PART WHERE ID = @PART_ID"
+        Assert.ThrowsAny(Of Exception)(Sub() InfraWinHelper.AddInfoWithLogicExtenderCommon({oRule}, oTable, oGrid, oNoServer, New ComponentModel.BackgroundWorker))
     End Sub
 
     <Fact>
@@ -383,7 +386,7 @@ Public Class LibraryTests
         Try
             Dim oTable As DataTable = oGrid.DataSource
             Dim oRules As New List(Of ExtendedQuery) From {
-                New ExtendedQuery With {.Query = "SELECT UNIT_PRICE FROM PART WHERE ID = @PART_ID", .QueryDescripton = "Price", .IsActive = True, .StartingColumnPosition = 3,
+                New ExtendedQuery With {.Query = "SELECT UNIT_PRICE FROM PART WHERE ID = @PART_ID AND @PART_ID IS NOT NULL", .QueryDescripton = "Price", .IsActive = True, .StartingColumnPosition = 3,
                     .FieldFormat = BravoBex.Settings_eBoard.FieldFormat.MONEY2},
                 New ExtendedQuery With {.Query = "SELECT DESCRIPTION AS PART_DESCRIPTION FROM PART WHERE ID = @PART_ID", .QueryDescripton = "Text", .Caption = "Description", .IsActive = True, .StartingColumnPosition = 1}}
             Using oCatcher As New MsgBoxCatcher
@@ -453,13 +456,23 @@ Public Class LibraryTests
             File.WriteAllText(Path.Combine(oFiles, "ReleaseNotes.txt"), "new version")
             File.WriteAllText(Path.Combine(oFiles, "BMSAddOnTest.dll"), "add-on")
             Run("python3", "-m zipfile -c """ & Path.Combine(oFiles, "app.zip") & """ """ & Path.Combine(oFiles, "ReleaseNotes.txt") & """")
-            For Each oBlob As String() In {({"mainapp-updates", "LibraryTests_1.0.zip", "ReleaseNotes.txt"}), ({"mainapp-updates", "LibraryTests_99.1.zip", "app.zip"}),
+            Dim oPut As Action(Of String, String, String) = Sub(c, n, f) Run("python3", """" & Path.Combine(oAzurite, "put_blob.py") & """ " & c & " " & n & " """ & Path.Combine(oFiles, f) & """ --endpoint " & oEndpoint)
+            ' The first archive of the new version is no zip file.
+            For Each oBlob As String() In {({"mainapp-updates", "LibraryTests_1.0.zip", "ReleaseNotes.txt"}), ({"mainapp-updates", "LibraryTests_99.1.zip", "ReleaseNotes.txt"}),
                                            ({"trial-addons", "BMSAddOnTest.dll", "BMSAddOnTest.dll"}), ({"reveal-dashboards", "Sales.rdash", "ReleaseNotes.txt"})}
-                Run("python3", """" & Path.Combine(oAzurite, "put_blob.py") & """ " & oBlob(0) & " " & oBlob(1) & " """ & Path.Combine(oFiles, oBlob(2)) & """ --endpoint " & oEndpoint)
+                oPut(oBlob(0), oBlob(1), oBlob(2))
             Next
             For i As Integer = 0 To 2
                 oSettings(oKeys(i)) = oEndpoint & "/" & {"mainapp-updates", "trial-addons", "reveal-dashboards"}(i)
             Next
+            Using oCatcher As New MsgBoxCatcher
+                Dim oAppVerCtrol As New AppVersionCtrol With {.oCALLING_FORM = oForm, .oPromptForDownload = False}
+                oAppVerCtrol.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
+                Assert.Contains("Error while unzipping file", oCatcher.AllText)
+                Assert.DoesNotContain("Please re-launch the app.", oCatcher.AllText)
+            End Using
+            Assert.True(oForm.Visible)
+            oPut("mainapp-updates", "LibraryTests_99.1.zip", "app.zip")
             Using oCatcher As New MsgBoxCatcher
                 Dim oAppVerCtrol As New AppVersionCtrol With {.oCALLING_FORM = oForm, .oPromptForDownload = False}
                 oAppVerCtrol.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
@@ -471,6 +484,10 @@ Public Class LibraryTests
             Assert.True(File.Exists(Path.Combine(TorsatraSharedData.TrialAddOnsFolder, "BMSAddOnTest.dll")))
             Assert.True(File.Exists(Path.Combine(TorsatraSharedData.RevealDashboardsForGridsTemplatesFolder, "Sales.rdash")))
             Assert.False(oForm.Visible)
+            Using oOld As New FDownloadUpdateAzure With {.oAzureContainerMainAppUpdateUrl = oEndpoint & "/mainapp-updates", .oParentAppBackupsFolder = oFiles, .BlobToDownloadName = "LibraryTests_99.1.zip"}
+                oOld.BlobDownload_OLD(Nothing, Nothing)
+            End Using
+            Assert.Equal(File.ReadAllBytes(Path.Combine(oFiles, "app.zip")), File.ReadAllBytes(Path.Combine(oFiles, "LibraryTests_99.1.zip")))
 
             TorsatraSharedData.MainAppName = "NoSuchApp"
             Using oCatcher As New MsgBoxCatcher
