@@ -465,20 +465,21 @@ Public Class LibraryTests
             For i As Integer = 0 To 2
                 oSettings(oKeys(i)) = oEndpoint & "/" & {"mainapp-updates", "trial-addons", "reveal-dashboards"}(i)
             Next
-            Using oCatcher As New MsgBoxCatcher
-                Dim oAppVerCtrol As New AppVersionCtrol With {.oCALLING_FORM = oForm, .oPromptForDownload = False}
-                oAppVerCtrol.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
-                Assert.Contains("Error while unzipping file", oCatcher.AllText)
-                Assert.DoesNotContain("Please re-launch the app.", oCatcher.AllText)
-            End Using
+            ' Runs the update check without its prompt; returns the messages it showed.
+            Dim oCheck As Func(Of String) = Function()
+                                                Using oCatcher As New MsgBoxCatcher
+                                                    Call New AppVersionCtrol With {.oCALLING_FORM = oForm, .oPromptForDownload = False}.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
+                                                    Return oCatcher.AllText
+                                                End Using
+                                            End Function
+            Dim oText As String = oCheck()
+            Assert.Contains("Error while unzipping file", oText)
+            Assert.DoesNotContain("Please re-launch the app.", oText)
             Assert.True(oForm.Visible)
             oPut("mainapp-updates", "LibraryTests_99.1.zip", "app.zip")
-            Using oCatcher As New MsgBoxCatcher
-                Dim oAppVerCtrol As New AppVersionCtrol With {.oCALLING_FORM = oForm, .oPromptForDownload = False}
-                oAppVerCtrol.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
-                Assert.Contains("Please re-launch the app.", oCatcher.AllText)
-                Assert.DoesNotContain("Error", oCatcher.AllText)
-            End Using
+            oText = oCheck()
+            Assert.Contains("Please re-launch the app.", oText)
+            Assert.DoesNotContain("Error", oText)
             Assert.Equal("new version", File.ReadAllText(Path.Combine(TorsatraSharedData.MainAppFolder, "ReleaseNotes.txt")))
             Assert.True(File.Exists(Path.Combine(TorsatraSharedData.BackupsFolder, "LibraryTests_99.1.zip")))
             Assert.True(File.Exists(Path.Combine(TorsatraSharedData.TrialAddOnsFolder, "BMSAddOnTest.dll")))
@@ -490,11 +491,7 @@ Public Class LibraryTests
             Assert.Equal(File.ReadAllBytes(Path.Combine(oFiles, "app.zip")), File.ReadAllBytes(Path.Combine(oFiles, "LibraryTests_99.1.zip")))
 
             TorsatraSharedData.MainAppName = "NoSuchApp"
-            Using oCatcher As New MsgBoxCatcher
-                Dim oAppVerCtrol As New AppVersionCtrol With {.oCALLING_FORM = oForm}
-                oAppVerCtrol.CheckIfMainAppOrAddOnsNewVersionIsAvailable()
-                Assert.Contains("You are running the latest version", oCatcher.AllText)
-            End Using
+            Assert.Contains("You are running the latest version", oCheck())
         Finally
             For i As Integer = 0 To 2
                 oSettings(oKeys(i)) = oUrls(i)
