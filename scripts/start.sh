@@ -4,7 +4,7 @@
 cd "$(dirname "$0")/.."
 ROOT=$PWD
 bash scripts/install.sh || exit 1
-for p in 003_ObnoRo/src/ObnoRo.vbproj examples/LibraryExample/LibraryExample.vbproj; do dotnet build $p -nologo -v q || exit 1; done
+for p in ObnoRo/ObnoRo.vbproj examples/LibraryExample/LibraryExample.vbproj; do dotnet build $p -nologo -v q || exit 1; done
 RUN=${IMPRINT_RUN:-$ROOT/run}
 DB=${IMPRINT_DB:-VMFG}
 PW=${IMPRINT_SYSADM_PASSWORD:-sysadm}
@@ -24,6 +24,6 @@ for i in $(seq 50); do up 1433 && up 8731 && break; sleep 0.2; done
 export LANG=en_US.UTF-8 MONO_IOMAP=all PATH="$ROOT/stubs/xdg-open:$PATH" OPENER_LOG="$RUN/opened.log" OUTLOOK_OUTBOX="$RUN/outbox"
 cd "$RUN"
 if [ "$1" = example ]; then EXE=$ROOT/examples/LibraryExample/bin/Debug/net48/LibraryExample.exe
-else EXE=$ROOT/003_ObnoRo/src/bin/Debug/net48/ObnoRo.exe; fi
+else EXE=$ROOT/ObnoRo/bin/Debug/net48/ObnoRo.exe; fi
 # Under Xvfb a window manager gives the windows their title bars (close, move).
 if [ -n "$DISPLAY" ]; then mono "$EXE"; else xvfb-run -a -s "-screen 0 1600x1000x24" sh -c 'openbox & exec mono "$0"' "$EXE"; fi
