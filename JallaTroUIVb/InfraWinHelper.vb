@@ -127,8 +127,8 @@ Public Class InfraWinHelper
 
 
             If AddExcelBehaviour Then
-                RemoveHandler DirectCast(oDGV, Control).KeyDown, AddressOf DGV_KeyDown 'this is an EXCEL Behaviour Key-Down , only when AddExcelBehaviour=TRUE
-                AddHandler DirectCast(oDGV, Control).KeyDown, AddressOf DGV_KeyDown 'this is an EXCEL Behaviour Key-Down , only when AddExcelBehaviour=TRUE
+                RemoveHandler oDGV.KeyDown, AddressOf DGV_KeyDown 'this is an EXCEL Behaviour Key-Down , only when AddExcelBehaviour=TRUE
+                AddHandler oDGV.KeyDown, AddressOf DGV_KeyDown 'this is an EXCEL Behaviour Key-Down , only when AddExcelBehaviour=TRUE
             End If
 
 
@@ -263,7 +263,7 @@ Public Class InfraWinHelper
     Public Shared Sub Format_DGV_and_Summaries_Common(oDGV As UltraGrid, Optional AddExcelBehaviour As Boolean = False, Optional UpdateRowCountLabelMethod As Action = Nothing)
         'By setting UpdateRowCointlabelMethod you instruct the Format_DGV_and_Summaries_Common to add this action to grid.Tag and then run it when 'Clear filters' is triggered from the right click context menu
         If Not IsNothing(UpdateRowCountLabelMethod) Then
-            DirectCast(oDGV, Control).Tag = UpdateRowCountLabelMethod
+            oDGV.Tag = UpdateRowCountLabelMethod
         End If
         Format_DGV_and_Summaries_Common(oDGV, AddExcelBehaviour)
     End Sub
@@ -414,7 +414,7 @@ Public Class InfraWinHelper
                 dlg.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
                 ' Colons become spaces, and slashes and dots become underscores. For example,
                 ' "Orders: 3/4 v1.2" becomes "Orders  3_4 v1_2".
-                dlg.FileName = DirectCast(oDGV, Control).Text.Replace(":", " ").
+                dlg.FileName = oDGV.Text.Replace(":", " ").
                     Replace("/", "_").Replace(".", "_")
                 dlg.AddExtension = True
                 If dlg.ShowDialog() = DialogResult.OK Then
@@ -494,7 +494,7 @@ Public Class InfraWinHelper
 
             End If
             If UpdateUltraGridText Then
-                DirectCast(oDGV, Control).Text = RowCountString
+                oDGV.Text = RowCountString
             End If
         Catch ex As Exception
             MsgBox("Error while updating rows count " & vbCrLf & ex.Message,
@@ -563,7 +563,7 @@ Public Class InfraWinHelper
 
             End If
             If UpdateUltraGridText Then
-                DirectCast(oDGV, Control).Text = RowCountString
+                oDGV.Text = RowCountString
             End If
         Catch ex As Exception
             MsgBox("Error while updating rows count 2." & vbCrLf & ex.Message,
@@ -599,11 +599,11 @@ Public Class InfraWinHelper
             ' Only the text before the first "(" is used. For example, "Open Orders (42)" gives
             ' "Open Orders", which drops the row-count suffix that GetDgvRowCount_Common can
             ' append.
-            oREVEAL.DashboardTitle = DirectCast(oDGV, Control).Text.Split("("c)(0).Trim
-            oREVEAL.Text = "Quick Dashboard - " & DirectCast(oDGV, Control).Text.Split("("c)(0).Trim
+            oREVEAL.DashboardTitle = oDGV.Text.Split("("c)(0).Trim
+            oREVEAL.Text = "Quick Dashboard - " & oDGV.Text.Split("("c)(0).Trim
             oREVEAL.ShowDialog()
             If Not IsNothing(oChiv) Then
-                oChiv.TE("Refreshed Dashboard for " & DirectCast(oDGV, Control).Name)
+                oChiv.TE("Refreshed Dashboard for " & oDGV.Name)
             End If
 
         Catch ex As Exception
@@ -618,7 +618,7 @@ Public Class InfraWinHelper
         Try
             Dim layoutPath As String = Application.LocalUserAppDataPath
             ' One layout file per grid Name, stored in the per-user, per-product-version folder.
-            DGV.DisplayLayout.SaveAsXml(layoutPath & "\" & DirectCast(DGV, Control).Name & "_LAYOUT.xml")
+            DGV.DisplayLayout.SaveAsXml(layoutPath & "\" & DGV.Name & "_LAYOUT.xml")
         Catch ex As Exception
 
         End Try
@@ -639,7 +639,7 @@ Public Class InfraWinHelper
         Try
             Dim di As New DirectoryInfo(Application.LocalUserAppDataPath)
             ' Matches only this grid's own layout file.
-            For Each file In di.GetFiles(DirectCast(DGV, Control).Name & "_LAYOUT.xml")
+            For Each file In di.GetFiles(DGV.Name & "_LAYOUT.xml")
                 file.Delete()
             Next
         Catch ex As Exception
@@ -650,7 +650,7 @@ Public Class InfraWinHelper
 
         Try
             Dim layoutPath As String = Application.LocalUserAppDataPath
-            DGV.DisplayLayout.LoadFromXml(layoutPath & "\" & DirectCast(DGV, Control).Name & "_LAYOUT.xml")
+            DGV.DisplayLayout.LoadFromXml(layoutPath & "\" & DGV.Name & "_LAYOUT.xml")
             ' Filters are cleared in every band, so a saved layout never brings filters back.
             For i As Integer = 0 To DGV.DisplayLayout.Bands.Count - 1
                 DGV.DisplayLayout.Bands(i).ColumnFilters.ClearAllFilters()
@@ -683,7 +683,7 @@ Public Class InfraWinHelper
             ' Every column is squeezed to one page width. Rows still flow onto as many pages as
             ' needed.
             e.DefaultLogicalPageLayoutInfo.FitWidthToPages = 1
-            e.DefaultLogicalPageLayoutInfo.PageHeader = DirectCast(oDGV_For_Printing_Common, Control).Text
+            e.DefaultLogicalPageLayoutInfo.PageHeader = oDGV_For_Printing_Common.Text
             e.DefaultLogicalPageLayoutInfo.PageHeaderHeight = 30
             e.DefaultLogicalPageLayoutInfo.PageHeaderAppearance.FontData.SizeInPoints = 14
             e.DefaultLogicalPageLayoutInfo.PageHeaderAppearance.TextHAlign = HAlign.Center
@@ -698,7 +698,7 @@ Public Class InfraWinHelper
             e.DefaultLogicalPageLayoutInfo.PageFooterBorderStyle = UIElementBorderStyle.Solid
 
             e.DefaultLogicalPageLayoutInfo.ClippingOverride = ClippingOverride.Yes
-            e.PrintDocument.DocumentName = DirectCast(oDGV_For_Printing_Common, Control).Text
+            e.PrintDocument.DocumentName = oDGV_For_Printing_Common.Text
             ' Margins are in hundredths of an inch, so 50 is half an inch.
             e.PrintDocument.DefaultPageSettings.Margins.Bottom = 50
             e.PrintDocument.DefaultPageSettings.Margins.Top = 50
@@ -874,11 +874,11 @@ Public Class InfraWinHelper
             Dim CorrectFolderPath As String
             ' DGV_RESULTS keeps views per report. The folder is named from the grid text before
             ' "(", with special characters removed. Other grids use their Name as the folder.
-            If DirectCast(oDGV, Control).Name = "DGV_RESULTS" Then
+            If oDGV.Name = "DGV_RESULTS" Then
                 CorrectFolderPath = TorsatraSharedData.GridSmartViewsFolder & "\Audits\" &
-                    StringOperations.RemoveSpecialCharacters(DirectCast(oDGV, Control).Text.Split("("c)(0).Trim)
+                    StringOperations.RemoveSpecialCharacters(oDGV.Text.Split("("c)(0).Trim)
             Else
-                CorrectFolderPath = TorsatraSharedData.GridSmartViewsFolder & "\" & DirectCast(oDGV, Control).Name
+                CorrectFolderPath = TorsatraSharedData.GridSmartViewsFolder & "\" & oDGV.Name
             End If
 
             If My.Computer.FileSystem.DirectoryExists(CorrectFolderPath) = False Then
@@ -1466,8 +1466,8 @@ Public Class InfraWinHelper
     Private Shared Sub UpdateRowCountLabel(oDGV As UltraGrid)
         ' Runs only when the Tag holds an Action, as stored by the three-argument Format overload.
         ' Any other Tag is ignored.
-        If Not IsNothing(TryCast(DirectCast(oDGV, Control).Tag, Action)) Then
-            TryCast(DirectCast(oDGV, Control).Tag, Action).Invoke()
+        If Not IsNothing(TryCast(oDGV.Tag, Action)) Then
+            TryCast(oDGV.Tag, Action).Invoke()
         End If
     End Sub
 #End Region 'GRID CONTEXT MENU
@@ -1624,30 +1624,30 @@ Public Class InfraWinHelper
     ''' grid from also acting on the key.
     ''' </summary>
     Private Shared Sub DGV_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs)
-        Select Case e.KeyValue
-            Case 40 'Key Down Arrow
+        Select Case e.KeyCode
+            Case Keys.Down
                 sender.PerformAction(UltraGridAction.ExitEditMode, False, False)
                 sender.PerformAction(UltraGridAction.BelowCell, False, False)
                 e.Handled = True
                 sender.PerformAction(UltraGridAction.FirstActivation, False, False)
-            Case 38 'Key Up Arrow
+            Case Keys.Up
                 sender.PerformAction(UltraGridAction.ExitEditMode, False, False)
                 sender.PerformAction(UltraGridAction.AboveCell, False, False)
                 e.Handled = True
                 sender.PerformAction(UltraGridAction.FirstActivation, False, False)
-            Case 39 'Key Right Arrow
+            Case Keys.Right
                 sender.PerformAction(UltraGridAction.ExitEditMode, False, False)
                 ' Moving past the last column continues on the next row. The left arrow does the
                 ' same backwards.
                 sender.PerformAction(UltraGridAction.NextCellAllRows, False, False)
                 e.Handled = True
                 sender.PerformAction(UltraGridAction.FirstActivation, False, False)
-            Case 37 'Key Left Arrow
+            Case Keys.Left
                 sender.PerformAction(UltraGridAction.ExitEditMode, False, False)
                 sender.PerformAction(UltraGridAction.PrevCellAllRows, False, False)
                 e.Handled = True
                 sender.PerformAction(UltraGridAction.FirstActivation, False, False)
-            Case 13 ' Enter Ley
+            Case Keys.Enter
                 sender.PerformAction(UltraGridAction.ExitEditMode, False, False)
                 sender.PerformAction(UltraGridAction.BelowCell, False, False)
                 e.Handled = True
@@ -1752,7 +1752,7 @@ Public Class InfraWinHelper
             End If
             Dim myItem As Microsoft.Office.Interop.Outlook._MailItem = CType(New Microsoft.Office.Interop.Outlook.Application().CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olMailItem), Microsoft.Office.Interop.Outlook.MailItem)
             Dim AttachmentFile As Object = Nothing
-            Dim oFileName As String = DirectCast(oDGV, Control).Text.Replace(":", " ").Replace("/", "_").Replace(".", "_") & ".xlsx"
+            Dim oFileName As String = oDGV.Text.Replace(":", " ").Replace("/", "_").Replace(".", "_") & ".xlsx"
             ' A fresh GUID folder per send keeps two sends of grids with the same caption from
             ' colliding.
             Dim oTempPath = Application.UserAppDataPath & "\" & System.Guid.NewGuid().ToString
