@@ -40,10 +40,8 @@ Public Class FDownloadUpdateAzure
                     End If
                     BGW_Download.ReportProgress(0, "Downloading upgrade to " & vbNewLine & oParentAppMainFolder & vbNewLine & "Please wait...")
                     Using downloadResponse As BlobDownloadInfo = BlobContainerClient.GetBlobClient(ZipBlob.Name).Download().Value
-                        Dim ms As System.IO.MemoryStream = New IO.MemoryStream()
-
                         Dim bytes() As Byte = New Byte(8192) {}
-                        Dim bytesSoFar As Long = downloadResponse.ContentLength
+                        Dim bytesToDownload As Long = downloadResponse.ContentLength
                         Dim totalReadSoFar As Integer = 0
                         Dim readLastTime As Integer = 1
                         Dim percent As Integer
@@ -51,10 +49,9 @@ Public Class FDownloadUpdateAzure
                             While readLastTime > 0
                                 readLastTime = downloadResponse.Content.Read(bytes, 0, bytes.Length)
                                 fileStream.Write(bytes, 0, readLastTime)
-                                ms.Write(bytes, 0, readLastTime)
                                 totalReadSoFar += readLastTime
-                                percent = (totalReadSoFar / bytesSoFar) * 100
-                                BGW_Download.ReportProgress(percent, "Total to Download: " & (bytesSoFar / 1024 / 1024).ToString("N1") & " Mb" & vbNewLine & "Remaining: " & ((bytesSoFar - totalReadSoFar) / 1024 / 1024).ToString("N1") & " Mb")
+                                percent = (totalReadSoFar / bytesToDownload) * 100
+                                BGW_Download.ReportProgress(percent, "Total to Download: " & (bytesToDownload / 1024 / 1024).ToString("N1") & " Mb" & vbNewLine & "Remaining: " & ((bytesToDownload - totalReadSoFar) / 1024 / 1024).ToString("N1") & " Mb")
                             End While
                         End Using
                     End Using
@@ -132,11 +129,10 @@ Public Class FDownloadUpdateAzure
             MsgBox("Error while downloading upgrade" & vbNewLine & "Please exit the application and try again." & vbNewLine & ex.Message, vbCritical, "BMS365")
         End Try
     End Sub
-    Public Function DownloadAddOnsOrRevealDashboardsUpdates(AzureContainerUrlByVal As String, DestinationFolder As String) As Boolean
+    Public Function DownloadAddOnsOrRevealDashboardsUpdates(AzureContainerUrl As String, DestinationFolder As String) As Boolean
         Try
-            Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(AzureContainerUrlByVal))
+            Dim BlobContainerClient As BlobContainerClient = New BlobContainerClient(New Uri(AzureContainerUrl))
             Dim ZipBlobs As System.Collections.Generic.IEnumerable(Of BlobItem) = BlobContainerClient.GetBlobs.Where(Function(x) x.Name.StartsWith("BMSAddOn") Or
-                                                x.Name.EndsWith("rdash") Or
                                                 x.Name.EndsWith("rdash") Or
                                                 x.Name.EndsWith("dei") Or
                                                 x.Name.EndsWith("bsv"))
@@ -249,7 +245,7 @@ Public Class FDownloadUpdateAzure
             While length > 0
                 ' reduce block size if length is smaller
                 Dim currentBlockSize As Integer = CType(Math.Min(blockSize, length), Integer)
-                Dim blockBytes(CType(currentBlockSize, Integer)) As Byte
+                Dim blockBytes(currentBlockSize) As Byte
                 Using memoryStream As New IO.MemoryStream
                     ' get the next block
                     blobClient.DownloadStreaming(New BlobDownloadOptions With {.Range = New Azure.HttpRange(position, currentBlockSize)}).Value.Content.CopyTo(memoryStream)
@@ -264,7 +260,7 @@ Public Class FDownloadUpdateAzure
                     If blobFullLength <= 0 Then
                         blobFullLength = 1
                     End If
-                    BGW_Download.ReportProgress((position / blobFullLength * 100), "Total Remaining: " & CType(CInt(length / blockSize), String) & " Mb")
+                    BGW_Download.ReportProgress((position / blobFullLength * 100), "Total Remaining: " & CInt(length / blockSize) & " Mb")
                 End Using
             End While
             fileStream.Close()
