@@ -3,7 +3,7 @@
 ''' </summary>
 Public Class FFuncPples
 
-    Private Sub FImportCOLinesFuncPples_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FFuncPples_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
     End Sub
 End Class

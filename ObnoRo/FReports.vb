@@ -20,7 +20,7 @@ Public Class FReports
     Private Property oQueryFromReport As String
     Private Property oAllControlsLoaded As Boolean = False
     Public Property oBARCODE_TYPE As String = "QRBarcode"
-    Private Sub FLabels_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FReports_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             Me.ReportViewer1.ProcessingMode = Microsoft.Reporting.WinForms.ProcessingMode.Local
             Me.ReportViewer1.ZoomMode = Microsoft.Reporting.WinForms.ZoomMode.FullPage
@@ -40,7 +40,7 @@ Public Class FReports
         End Try
     End Sub
 
-    Private Sub FLabels_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub FReports_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         CMBO_DATABASES.DataSource = TorsatraSharedData.SqlDatabasesArray
         ' SqlDatabasesArray needs at least one entry. This handler has no error trap.
@@ -57,7 +57,7 @@ Public Class FReports
         Call StartSocketServer()
     End Sub
 
-    Private Sub FLabels_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FReports_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Printer, copies, template and checkbox values are bound to settings and saved on close.
         My.Settings.Save()
     End Sub
@@ -66,7 +66,7 @@ Public Class FReports
         Starting()
     End Sub
 
-    Private Sub ComboLabelReportName_ValueChanged(sender As Object, e As EventArgs) Handles ComboReportNames.ValueChanged
+    Private Sub ComboReportNames_ValueChanged(sender As Object, e As EventArgs) Handles ComboReportNames.ValueChanged
         Try
             If Not oAllControlsLoaded Then Exit Sub
 
@@ -99,11 +99,11 @@ Public Class FReports
         End Try
     End Sub
 
-    Private Sub DGV_DOCUMENTS_AfterRowFilterChanged(sender As Object, e As AfterRowFilterChangedEventArgs) Handles DGV_IMPRINT_DOCS.AfterRowFilterChanged
+    Private Sub DGV_IMPRINT_DOCS_AfterRowFilterChanged(sender As Object, e As AfterRowFilterChangedEventArgs) Handles DGV_IMPRINT_DOCS.AfterRowFilterChanged
         UpdateGridRowCountAction()
     End Sub
 
-    Private Sub TB_DOC_ID_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TbReportFilter.KeyPress
+    Private Sub TbReportFilter_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TbReportFilter.KeyPress
         ' Setting Handled keeps the Enter key from reaching the editor after the search runs.
         If Asc(e.KeyChar) = Keys.Enter Then
             Call PopulateDtForDGV_IMPRINT_DOCS()
@@ -487,7 +487,7 @@ Public Class FReports
 
     End Sub
 
-    Private Sub Label12_Click(sender As Object, e As EventArgs) Handles LblClose.Click
+    Private Sub LblClose_Click(sender As Object, e As EventArgs) Handles LblClose.Click
         Me.Close()
     End Sub
 
@@ -553,14 +553,14 @@ Public Class FReports
         If Not IsSocketServerRunning Then
             ' The listener binds to the first address that localhost resolves to rather than to
             ' every interface, so requests are expected from programs on this machine.
-            Dim fakeAdd As Long = Dns.Resolve("localhost").AddressList(0).Address
-            Dim realAdd As New IPAddress(fakeAdd)
+            Dim localhostAddressNumber As Long = Dns.Resolve("localhost").AddressList(0).Address
+            Dim localhostAddress As New IPAddress(localhostAddressNumber)
             IsSocketServerTryingToStart = True
             Try
 
                 ' The port is fixed; client programs must connect to 23370. If it is already in
                 ' use, Start throws and the form runs without the socket server.
-                Server = New TcpListener(realAdd, 23370)
+                Server = New TcpListener(localhostAddress, 23370)
                 Server.Start()
                 IsSocketServerRunning = True
                 ' A single pool work item waits for the first client. Each accepted client queues

@@ -224,14 +224,14 @@ Module Module1
                 myTorsatraIcon.Save(br)
             End Using
 
-            Dim trgzPath As String
+            Dim targetPath As String
             Dim shortcutPath As String
             Dim WSH As New IWshRuntimeLibrary.WshShell
-            trgzPath = TorsatraSharedData.MainAppFolder & "\Executable\Setup.exe"
+            targetPath = TorsatraSharedData.MainAppFolder & "\Executable\Setup.exe"
             shortcutPath = TorsatraSharedData.MainAppFolder & "\Executable"
             ' The shortcut goes in the app folder and points to Executable\Setup.exe.
             Dim shortcut As IWshRuntimeLibrary.IWshShortcut = CType(WSH.CreateShortcut(appDataFolderPath & "\" & shortcutName & ".lnk"), IWshRuntimeLibrary.IWshShortcut)
-            shortcut.TargetPath = trgzPath
+            shortcut.TargetPath = targetPath
             ' Value 1 opens the target in a normal, activated window.
             shortcut.WindowStyle = 1
             shortcut.Description = shortcutName
