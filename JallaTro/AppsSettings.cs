@@ -1,4 +1,4 @@
-// Settings and licensing models shared with the settings control of part 002.
+// Settings and licensing models shared with the BravoBex settings control.
 namespace JallaTro.AppsSettings
 {
     public class FinBoardSettings

@@ -119,7 +119,7 @@ End Module
 
 Public Class ImprintJobs
 
-    <Fact> Public Sub Job01_02_FirstStartShowsSettingsSavesThemAndOpensTheMainWindow()
+    <Fact> Public Sub FirstStartShowsSettingsSavesThemAndOpensTheMainWindow()
         Dim oWork = Path.Combine(Path.GetTempPath(), "ImprintTests", "start-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(oWork)
         Dim oOldDir = Environment.CurrentDirectory
@@ -169,7 +169,7 @@ Public Class ImprintJobs
         End Try
     End Sub
 
-    <Fact> Public Sub Job02_03_SettingsShowStoredValuesAndTestTheConnection()
+    <Fact> Public Sub SettingsShowStoredValuesAndTestTheConnection()
         ImprintSettings.SqlServerName = ErpServer()
         ImprintSettings.SqlDatabaseName = Db
         ImprintSettings.EncryptSysPwd = EncryptXml.EncryptText("sysadm", "ENCRYPTION-KEY-PLACEHOLDER")
@@ -190,7 +190,7 @@ Public Class ImprintJobs
         End Using
     End Sub
 
-    <Fact> Public Sub Job05_06_TemplatesSwitchFilterLabelAndType()
+    <Fact> Public Sub TemplatesSwitchFilterLabelAndType()
         WithReports(True, Sub(f, c)
                               Assert.Equal("TORSATRA Imprint \ " & Db, f.Text)
                               For Each t In {"Part_Identification_Label|Part ID|False", "Location_Identification_Label|Location ID|False",
@@ -212,7 +212,7 @@ Public Class ImprintJobs
                           End Sub)
     End Sub
 
-    <Fact> Public Sub Job07_RefreshIsBehindTheLicenceGate()
+    <Fact> Public Sub RefreshIsBehindTheLicenceGate()
         WithReports(False, Sub(f, c)
                                SelectTemplate(f, "Part_Identification_Label")
                                f.BtnSearch.PerformClick()
@@ -221,7 +221,7 @@ Public Class ImprintJobs
                            End Sub)
     End Sub
 
-    <Fact> Public Sub Job07_11_RefreshListsDocumentsFormatted()
+    <Fact> Public Sub RefreshListsDocumentsFormatted()
         WithReports(True, Sub(f, c)
                               SelectTemplate(f, "Part_Identification_Label")
                               f.BtnSearch.PerformClick()
@@ -248,7 +248,7 @@ Public Class ImprintJobs
                           End Sub)
     End Sub
 
-    <Fact> Public Sub Job08_SelectingARowRendersItsLabelWithABarcode()
+    <Fact> Public Sub SelectingARowRendersItsLabelWithABarcode()
         WithReports(True, Sub(f, c)
                               SelectTemplate(f, "Location_Identification_Label")
                               f.BtnSearch.PerformClick()
@@ -264,7 +264,7 @@ Public Class ImprintJobs
                           End Sub)
     End Sub
 
-    <Fact> Public Sub Job08_TemplateWithoutUniqueIdColumnGivesAMessage()
+    <Fact> Public Sub TemplateWithoutUniqueIdColumnGivesAMessage()
         WithReports(True, Sub(f, c)
                               File.WriteAllText(Rdl("No_Id_Label"), File.ReadAllText(Rdl("Location_Identification_Label")).Replace("SELECT L.ID AS UNIQUE_ID,", "SELECT"))
                               f.ComboReportNames.Items.Add(Rdl("No_Id_Label"), "No id label")
@@ -275,7 +275,7 @@ Public Class ImprintJobs
                           End Sub)
     End Sub
 
-    <Fact> Public Sub Job09_10_BadCopiesAndPageSettingsGiveMessages()
+    <Fact> Public Sub BadCopiesAndPageSettingsGiveMessages()
         WithReports(True, Sub(f, c)
                               SelectTemplate(f, "Part_Trace_By_Transaction_Id")
                               f.TB_NUMBER_OF_COPIES.Text = "two"
@@ -288,7 +288,7 @@ Public Class ImprintJobs
                           End Sub)
     End Sub
 
-    <Fact> Public Sub Job13_SocketCommandSwitchesTemplateFillsFilterAndLists()
+    <Fact> Public Sub SocketCommandSwitchesTemplateFillsFilterAndLists()
         WithReports(True, Sub(f, c)
                               SelectTemplate(f, "Part_Identification_Label")
                               Dim oThread As Integer
@@ -313,7 +313,7 @@ Public Class ImprintJobs
                           End Sub)
     End Sub
 
-    <Fact> Public Sub Job14_FunctioningPrinciplesTextComesFromTheFormResources()
+    <Fact> Public Sub FunctioningPrinciplesTextComesFromTheFormResources()
         Using f As New FFuncPples
             Assert.Contains("UNIQUE_ID", f.UltraFormattedTextEditor1.Text)
             Assert.Contains("23370", f.UltraFormattedTextEditor1.Text)
@@ -321,7 +321,7 @@ Public Class ImprintJobs
         End Using
     End Sub
 
-    <Fact> Public Sub Job15_SettingsFromTheStatusBarAndTheBarcodeTypeFollows()
+    <Fact> Public Sub SettingsFromTheStatusBarAndTheBarcodeTypeFollows()
         Module1.oCompletePathToConfigFile = Path.Combine(Path.GetTempPath(), "ImprintTests", Guid.NewGuid.ToString("N") & ".json")
         Dim saveDataMatrix As Action(Of Form) = Sub(frm)
                                                     Dim s = TryCast(frm, FSettings)
@@ -339,7 +339,7 @@ Public Class ImprintJobs
                           End Sub, saveDataMatrix)
     End Sub
 
-    <Fact> Public Sub Job17_ClosingRemembersPrinterCopiesTemplateAndCheckBoxes()
+    <Fact> Public Sub ClosingRemembersPrinterCopiesTemplateAndCheckBoxes()
         Using c As New MsgBoxCatcher
             Dim f = OpenReports(True)
             SelectTemplate(f, "Location_Identification_Label")
