@@ -609,9 +609,8 @@ Public Class FReports
                 End SyncLock
                 oClient = Client
 
-                ' The writer and reader are not disposed, because disposing either one would also
-                ' close the client's network stream.
-                Dim os As New StreamWriter(Client.GetStream())
+                ' The reader is not disposed, because disposing it would also close the client's
+                ' network stream.
                 Dim Sr As New StreamReader(Client.GetStream())
                 Try
                     If Sr.BaseStream.CanRead Then

@@ -225,17 +225,17 @@ Module Module1
             End Using
 
             Dim targetPath As String
-            Dim shortcutPath As String
+            Dim workingDirectory As String
             Dim WSH As New IWshRuntimeLibrary.WshShell
             targetPath = TorsatraSharedData.MainAppFolder & "\Executable\Setup.exe"
-            shortcutPath = TorsatraSharedData.MainAppFolder & "\Executable"
+            workingDirectory = TorsatraSharedData.MainAppFolder & "\Executable"
             ' The shortcut goes in the app folder and points to Executable\Setup.exe.
             Dim shortcut As IWshRuntimeLibrary.IWshShortcut = CType(WSH.CreateShortcut(appDataFolderPath & "\" & shortcutName & ".lnk"), IWshRuntimeLibrary.IWshShortcut)
             shortcut.TargetPath = targetPath
             ' Value 1 opens the target in a normal, activated window.
             shortcut.WindowStyle = 1
             shortcut.Description = shortcutName
-            shortcut.WorkingDirectory = shortcutPath
+            shortcut.WorkingDirectory = workingDirectory
             shortcut.IconLocation = completePathToIconFile
             shortcut.Save()
             Return True
