@@ -24,8 +24,8 @@ namespace BravoBex.Settings_eBoard
         /// </summary>
         public AppSettingsCollections(string MainAppFolder)
         {
-            MainAppSettings = new BravoBex.Settings_eBoard.MainSettings();
-            MainAppSettingsNotInGrid = new BravoBex.Settings_eBoard.MainSettingsNotInGrid
+            MainAppSettings = new MainSettings();
+            MainAppSettingsNotInGrid = new MainSettingsNotInGrid
             {
                 MainApplicationFolder = MainAppFolder,
                 RdlFilesFolderPath = MainAppFolder + @"\RDL Files"
