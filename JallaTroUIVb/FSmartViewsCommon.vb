@@ -18,7 +18,7 @@ Public Class FSmartViewsCommon
 
 
     Private Property oCompletePathToSmartViewsForGridExtension() As String
-    Private Sub FSmartViews_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FSmartViewsCommon_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Try
 
@@ -45,7 +45,7 @@ Public Class FSmartViewsCommon
         End Try
 
     End Sub
-    Private Sub FSmartViews_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub FSmartViewsCommon_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
 
         ' Persists the Keep Filters choice, which the binding writes into the settings on every
         ' change.
